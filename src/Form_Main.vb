@@ -581,6 +581,17 @@ Public Class Form_Main
         Call BackGraphics_Make()
     End Sub
 
+    Private Sub Form_Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    End Sub
+    Private Sub Title()
+    End Sub
+    Private Sub Game_Play()
+    End Sub
+    Private Sub Ending()
+    End Sub
+    Private Sub Preview_Mode()
+    End Sub
+
     ''' <summary>
     ''' ゲーム開始準備
     ''' </summary>

@@ -65,7 +65,7 @@ Public Class Mouse
         ButtonLocker = ButtomKey.Nothing
     End Sub
 
-    Public Property Position(ByVal Name As PositionKey) As Point
+    Default Public Property Position(ByVal Name As PositionKey) As Point
         Get
             If (Me.ButtonLocker = ButtomKey.Nothing) Then
                 ' Without a button lock, keys at or above the current locker see the pointer and

@@ -24,6 +24,18 @@ Public Class OperationHint
         LPush = &H2
         RPush = &H4
         Roll = &H8
+        ''' <summary>Grabbing and dragging the cup.</summary>
+        Cup = LPush
+        ''' <summary>Circling round the mouth.</summary>
+        LungSlope = Grind
+        ''' <summary>A click in the mouth.</summary>
+        MouthOpen = LPush
+        ''' <summary>The empty beat that makes the other entry blink.</summary>
+        None = [Nothing]
+        ''' <summary>Dragging the timer's pendulum or body.</summary>
+        Operation = LPush
+        ''' <summary>The empty beat that makes the pendulum's mark blink.</summary>
+        Light = [Nothing]
     End Enum
     Public HintLocate As Point
     ''' <summary>
@@ -244,7 +256,7 @@ Public Class OperationHint
         ' from it.
         If _HintWithCursor Then
             With CommonInfo.MouseData
-                HintPoint += New Size(.Item(Mouse.PositionKey.Master))
+                HintPoint += New Size(.Position(Mouse.PositionKey.Master))
             End With
         End If
         Grp.DrawImage(GrpPage(PageIndex.Mouse).Bmp, HintPoint)

@@ -115,7 +115,7 @@ Public Class Pot
             If PotData._CompleteFlag Then
             Else
                 PotData._CompleteFlag = Value
-                mySign.Item("Finish") = True
+                mySign("Finish") = True
             End If
         End Set
     End Property
@@ -126,27 +126,26 @@ Public Class Pot
     Public Sub Behaving()
         Dim HoveredArea As AreaNo, Delta As Integer
         ' The hit test runs every tick, even while the pot is held or moving.
-        HoveredArea = Me.HoverArea(CommonInfo.MouseData.Item(Mouse.PositionKey.Pot))
+        HoveredArea = Me.HoverArea(CommonInfo.MouseData.Position(Mouse.PositionKey.Pot))
 
         Select Case _Status
             Case StatusNo.Taiki
                 '---------------------------------------
                 '----- 待機時
                 '---------------------------------------
-                With CommonInfo
                     Select Case HoveredArea
                         Case AreaNo.HotwaterGauge
                             _Status = StatusNo.Tameru
                             '水増やし時
                             HotWater.SeesawButton.Clear()
-                            With .MouseData
+                            With MouseData
                                 If .GetLocckersName(Mouse.PositionKey.Pot) Then
                                 Else
                                     .Locked(Mouse.PositionKey.Pot)
                                     .Cursor = Cursors.Hand
                                 End If
                             End With
-                            With .OpHint
+                            With OpHint
                                 .ActionShow.Clear()
                                 ' Alternating left and right marks show that the buttons must be
                                 ' clicked in turn.
@@ -160,15 +159,15 @@ Public Class Pot
                         Case AreaNo.PressureGauge
                             _Status = StatusNo.Sousa
                             '火力調節時
-                            .MouseData.Delta(True) = 0
-                            With .MouseData
+                            MouseData.Delta(True) = 0
+                            With MouseData
                                 If .GetLocckersName(Mouse.PositionKey.Pot) Then
                                 Else
                                     .Locked(Mouse.PositionKey.Pot)
                                     .Cursor = Cursors.Hand
                                 End If
                             End With
-                            With .OpHint
+                            With OpHint
                                 .ActionShow.Clear()
                                 .ActionShow.Enqueue(OperationHint.ActionBit.Roll)
                                 ' The empty entry makes the wheel mark blink.
@@ -183,7 +182,7 @@ Public Class Pot
                             If Me.HotWater.OutFlag Then
                                 '出湯中
                             Else
-                                With .MouseData
+                                With MouseData
                                     If .GetLocckersName(Mouse.PositionKey.Pot) Then
                                     Else
                                         .Locked(Mouse.PositionKey.Pot)
@@ -199,9 +198,9 @@ Public Class Pot
                                         ' This keeps the grab offset so the pot does not jump to
                                         ' the cursor. A pot at 200 grabbed at 260 gives -60, and
                                         ' its top then stays 60 above the cursor while dragging.
-                                        PotData.CatchY = _Position.Y - .Item(Mouse.PositionKey.Pot).Y
+                                        PotData.CatchY = _Position.Y - .Position(Mouse.PositionKey.Pot).Y
                                         .Locked(Mouse.ButtomKey.Pot)
-                                        If Me.mySign.Item("Finish") Then
+                                        If Me.mySign("Finish") Then
                                             Me.mySign.Blink("Finish") = True
                                         End If
                                         .Cursor = Cursors.PanNorth
@@ -226,11 +225,11 @@ Public Class Pot
                                 ' This is the shortcut. Left fills to 100, not TankMax. Right
                                 ' hands 100 to the output whatever the gauge held, empties the
                                 ' gauge and marks the pot complete.
-                                If .MouseData.LeftButton(Mouse.ButtomKey.Pot) AndAlso HotWater.Gauge <> 100 Then
+                                If MouseData.LeftButton(Mouse.ButtomKey.Pot) AndAlso HotWater.Gauge <> 100 Then
                                     'タンク満たす
                                     HotWater.Gauge = 100
                                     Beep()
-                                ElseIf .MouseData.RightButton(Mouse.ButtomKey.Pot) AndAlso HotWater.Gauge > 0 Then
+                                ElseIf MouseData.RightButton(Mouse.ButtomKey.Pot) AndAlso HotWater.Gauge > 0 Then
                                     '鍋に移す
                                     _Status = StatusNo.Sousa
                                     HotWater._OutValue = 100
@@ -242,29 +241,25 @@ Public Class Pot
 
                         Case AreaNo.Free
                             '無関係
-                            With CommonInfo
-                                If .MouseData.GetLocckersName(Mouse.PositionKey.Pot) Then
-                                    .MouseData.Locked(Mouse.PositionKey.Pot)
-                                    .MouseData.Cursor = Cursors.Default
-                                    .OpHint.Enabled = False
+                                If MouseData.GetLocckersName(Mouse.PositionKey.Pot) Then
+                                    MouseData.Locked(Mouse.PositionKey.Pot)
+                                    MouseData.Cursor = Cursors.Default
+                                    OpHint.Enabled = False
                                 End If
-                            End With '.MouseData
 
                     End Select
-                End With '.
 
 
             Case StatusNo.Tameru
                 '---------------------------------------
                 '----- 水増やし時 -----
                 '---------------------------------------
-                With CommonInfo
                     Dim BTN As SeesawButtonSystem.Button
                     ' While a button is held, the state stays Tameru even if the cursor leaves the
                     ' gauge.
-                    If .MouseData.LeftButton(Mouse.ButtomKey.HotWater) Then
+                    If MouseData.LeftButton(Mouse.ButtomKey.HotWater) Then
                         BTN = SeesawButtonSystem.Button.Left
-                    ElseIf .MouseData.RightButton(Mouse.ButtomKey.HotWater) Then
+                    ElseIf MouseData.RightButton(Mouse.ButtomKey.HotWater) Then
                         BTN = SeesawButtonSystem.Button.Right
                     Else
                         BTN = SeesawButtonSystem.Button.Nothing
@@ -283,7 +278,7 @@ Public Class Pot
                             _Status = StatusNo.Taiki
                         End If
                     Else
-                        With .MouseData
+                        With MouseData
                             .Locked(Mouse.ButtomKey.HotWater)
                             If HotWater.SeesawButton.Permit(BTN) Then
                                 HotWater.AddCounter = 0
@@ -307,7 +302,6 @@ Public Class Pot
 
                     End If
 
-                End With
 
             Case StatusNo.Sousa
                 '---------------------------------------
@@ -340,7 +334,7 @@ Public Class Pot
                     If .LeftButton(Mouse.ButtomKey.Pot) Then
                         '機能中
                         Dim Max As Integer, Min As Integer
-                        _Position.Y = .Item(Mouse.PositionKey.Pot).Y + PotData.CatchY
+                        _Position.Y = .Position(Mouse.PositionKey.Pot).Y + PotData.CatchY
                         ' Min lets the pot rise two thirds of its width above the top edge; for
                         ' example, a width of 300 gives -200.
                         Min = -(GrpPage(PageIndex.Pot).Bmp.Size.Width \ 3) * &H2
@@ -353,13 +347,13 @@ Public Class Pot
                         If PotData._CompleteFlag Then
                             '盛り付け制限
                             If _Position.Y < 33 Then
-                                If Me.mySign.Item("Finish") Then
-                                    Me.mySign.Item("Finish") = False
+                                If Me.mySign("Finish") Then
+                                    Me.mySign("Finish") = False
                                 End If
                             Else
-                                If Me.mySign.Item("Finish") Then
+                                If Me.mySign("Finish") Then
                                 Else
-                                    Me.mySign.Item("Finish") = True
+                                    Me.mySign("Finish") = True
                                 End If
                             End If
                         End If

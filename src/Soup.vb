@@ -236,6 +236,9 @@ Public Class Soup
     ''' VB True is -1, so this clamps Hi to 0 to 100. The result grows from 32 at the bottom to 48;
     ''' for example, 60 gives 42.
     ''' </summary>
+    Public Sub Draw(ByVal Grp As Graphics)
+    End Sub
+
     Public Function GetHalfWidth(ByVal Hi As Integer) As Byte
         Hi = (0 - Hi) * (Hi > 0) + (Hi > 100) * (Hi - 100)
         Return 32 + Hi \ 6

@@ -176,8 +176,8 @@ Partial Public Class Timer_3min
                         ElseIf AreaJudge(_Position + TimerData.Center - New Point(0, 57), 13, CommonInfo.MouseData(Mouse.PositionKey.Timer)) = True Then
                             If CommonInfo.ShortCut = True Then
                                 With CommonInfo.MouseData
-                                    If .GetLocckersName(2) = False Then
-                                        .Locked(2)
+                                    If .GetLocckersName(Mouse.PositionKey.Pot) = False Then
+                                        .Locked(Mouse.PositionKey.Pot)
                                     End If
                                     .Cursor = Cursors.Hand
                                 End With

@@ -104,6 +104,8 @@ Public Class Hasi
     '-------------
     'パブリック関数
     '-------------
+    Public Sub Behaving()
+    End Sub
     Public Sub Draw(ByVal Grp As Graphics)
         ' Static is kept between calls, so each Show draw alternates the tilt.
         Static Next_PartNo As PartNo = PartNo.Lower
