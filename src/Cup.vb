@@ -132,6 +132,157 @@ Public Class Cup
     End Property
 #End Region
 
+    Public Sub New()
+        Me.myNoodles = New Noodles
+        Me.myNaruto = New Naruto
+        Me.mySteam = New Steam
+        ReDim Me._Position(1)
+
+        ' The cup is 122 px tall, the grab zone in Action. Its center X, 53, lies under the noodles
+        ' (seven 15 px strands 8 px apart from Soup.Position + 22), so the Center stop puts the cup
+        ' in the middle of the screen. StopX follows PointNo: Right, where the cup waits, Center,
+        ' the goal, and Left, the first place short of the dust area (X < 9).
+        With Me.CupData
+            .Size = New Size(106, 122)
+            .Center = New Point(53, 61)
+            .StopX = New Integer() {CommonInfo.ScreenData.Client.Width - .Size.Width - 10, _
+                                    CommonInfo.ScreenData.Client.Width \ 2 - .Center.X, _
+                                    9}
+        End With
+
+        Me.mySign = New ActionSign
+        With Me.mySign
+            ' The Stop area frames the Center stop 8 px wider than the cup on each side, so its
+            ' outline shows around the cup drawn over it.
+            .Add("Stop", New ActionSign.DataCapsule_Area( _
+                         New Rectangle(Me.CupData.StopX(CupParameter.PointNo.Center) - 8, _
+                                       CommonInfo.ScreenData.Table.Y - Me.CupData.Size.Height - 8, _
+                                       Me.CupData.Size.Width + 16, Me.CupData.Size.Height + 7), _
+                         Color.Yellow))
+            ' The arrow runs above the lifted cup toward the left edge and creeps left while it
+            ' blinks.
+            .Add("DustArrow", New ActionSign.DataCapsule_Arrow_Straight( _
+                              New ActionSign.DataCapsule_Arrow_Straight.PointParameter( _
+                                  New Point(CommonInfo.ScreenData.Table.X + 8, CommonInfo.ScreenData.Table.Y - Me.CupData.Size.Height - 16), _
+                                  New Point(-1, 0)), _
+                              New ActionSign.DataCapsule_Arrow_Straight.PointParameter( _
+                                  New Point(16, CommonInfo.ScreenData.Table.Y - Me.CupData.Size.Height - 16), _
+                                  New Point(-1, 0)), _
+                              Color.Red, 6, True))
+            ' The throw-away place is the left edge of the cup's row, where a cup let go at X < 9
+            ' falls.
+            .Add("DustArea", New ActionSign.DataCapsule_Area( _
+                             New Rectangle(0, CommonInfo.ScreenData.Table.Y - Me.CupData.Size.Height, 40, Me.CupData.Size.Height - 1), _
+                             Color.Red))
+        End With
+
+        ReDim Me.GrpPage(PageIndex.Length - 1)
+        Me.Make()
+    End Sub
+
+    ''' <summary>
+    ''' Page Cup holds two frames side by side, each CupData.Size. Frame 0 is the back: walls, base
+    ''' and rim ends around a clear inside, so the soup and noodles drawn before the cup show
+    ''' through. Frame 1 is the front, the opaque outside that covers them. Page Lid is the lid
+    ''' seen edge-on, 116 px wide: the 107 px cover and the 9 px tab that the peel folds up first.
+    ''' </summary>
+    Private Sub Make()
+        Dim W As Integer = Me.CupData.Size.Width, H As Integer = Me.CupData.Size.Height
+        Dim CX As Integer = Me.CupData.Center.X
+        ' The inside follows Soup.GetHalfWidth: 32 px each side at the inner bottom (y 116),
+        ' widening to 48 at y 16 and straight above. The wall is 3 px, with a 6 px base below and
+        ' a rim band on top.
+        Dim Outer() As Point = {New Point(CX - 52, 0), New Point(CX + 52, 0), New Point(CX + 52, 5), _
+                                New Point(CX + 51, 16), New Point(CX + 35, 116), New Point(CX + 34, H - 1), _
+                                New Point(CX - 34, H - 1), New Point(CX - 35, 116), New Point(CX - 51, 16), _
+                                New Point(CX - 52, 5)}
+        Dim Inner() As Point = {New Point(CX - 48, 0), New Point(CX + 48, 0), New Point(CX + 48, 16), _
+                                New Point(CX + 32, 116), New Point(CX - 32, 116), New Point(CX - 48, 16)}
+        Dim Front(Outer.Length - 1) As Point
+        Dim Path As New Drawing2D.GraphicsPath
+        Dim Shade As Drawing2D.LinearGradientBrush
+
+        With Me.GrpPage(PageIndex.Cup)
+            .Bmp = New Bitmap(W * 2, H)
+            .Grp = Graphics.FromImage(.Bmp)
+
+            '奥側
+            ' The two figures fill as a ring. The inside's top edge stays as a faint far rim.
+            Path.AddPolygon(Outer)
+            Path.AddPolygon(Inner)
+            .Grp.FillPath(New SolidBrush(Color.FromArgb(&HFFF4EEDC)), Path)
+            .Grp.DrawPolygon(Pens.Gray, Outer)
+            .Grp.DrawPolygon(New Pen(Color.FromArgb(96, Color.Gray)), Inner)
+
+            '手前側
+            For n As Integer = 0 To Outer.Length - 1
+                Front(n) = Outer(n) + New Size(W, 0)
+            Next
+            Shade = New Drawing2D.LinearGradientBrush(New Point(W, 0), New Point(W * 2, 0), Color.White, Color.White)
+            Dim Blend As New Drawing2D.ColorBlend
+            Blend.Colors = New Color() {Color.Gainsboro, Color.White, Color.Silver}
+            Blend.Positions = New Single() {0.0!, 0.35!, 1.0!}
+            Shade.InterpolationColors = Blend
+            .Grp.FillPolygon(Shade, Front)
+
+            Path.Reset()
+            Path.AddPolygon(Front)
+            .Grp.SetClip(Path)
+            ' A red label with a white wave, and a grey rim band.
+            .Grp.FillRectangle(New SolidBrush(Color.FromArgb(&HFFD02020)), W, 36, W, 40)
+            .Grp.DrawBezier(New Pen(Color.White, 3.0!), New Point(W, 58), New Point(W + 36, 44), _
+                            New Point(W + 70, 70), New Point(W * 2, 54))
+            .Grp.FillRectangle(Brushes.LightGray, W, 0, W, 6)
+            .Grp.ResetClip()
+            .Grp.DrawLine(Pens.DarkGray, Front(2), Front(9))
+            .Grp.DrawPolygon(Pens.Gray, Front)
+        End With
+
+        '蓋
+        With Me.GrpPage(PageIndex.Lid)
+            .Bmp = New Bitmap(116, 10)
+            .Grp = Graphics.FromImage(.Bmp)
+            .Grp.FillRectangle(New Drawing2D.LinearGradientBrush(New Point(0, 1), New Point(0, 9), Color.White, Color.Silver), 0, 1, 107, 8)
+            .Grp.FillRectangle(Brushes.Red, 1, 2, 105, 2)
+            .Grp.DrawRectangle(Pens.Gray, 0, 1, 106, 7)
+            ' The tab, the last 9 px strip.
+            .Grp.FillRectangle(Brushes.Silver, 107, 3, 8, 4)
+            .Grp.DrawRectangle(Pens.Gray, 107, 3, 8, 4)
+
+            ' Matrix33 is the alpha scale that the lid's fade lowers.
+            .Mtrx = New Imaging.ColorMatrix
+            .Attr = New Imaging.ImageAttributes
+            .Attr.SetColorMatrix(.Mtrx)
+        End With
+
+        Path.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Sets the cup up for a new game: waiting at the Right stop on the table with its lid on, no
+    ''' partner, the Center stop as its goal and no sign shown.
+    ''' </summary>
+    Public Sub Initialize()
+        Me._StatusCup = CupStatus.Oku
+        Me._Partner = Name.Nothing
+        Me._Position(0) = New Point(Me.CupData.StopX(CupParameter.PointNo.Right), CommonInfo.ScreenData.Table.Y - Me.CupData.Size.Height)
+        Me._Position(1) = Me._Position(0) - New Size(0, 1)
+        Me.SubStatusLid = LidStatus.Futa
+        With Me.CupData
+            .GoalNo = CupParameter.PointNo.Center
+            .Angle = 0
+            .Empty = False
+        End With
+        For Each Key As String In New String() {"Stop", "DustArrow", "DustArea"}
+            Me.mySign(Key) = False
+            Me.mySign.Blink(Key) = False
+        Next
+
+        Me.myNoodles.Initialize()
+        Me.myNaruto.Initialize()
+        Me.mySteam.Initialize()
+    End Sub
+
     Public Sub Behaving()
         Me.myNoodles.Behaving()
 

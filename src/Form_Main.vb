@@ -581,15 +581,294 @@ Public Class Form_Main
         Call BackGraphics_Make()
     End Sub
 
+    ''' <summary>
+    ''' フォーム読み込み時に実行される　ハンドラと最初のフレームが使うものを作る
+    ''' </summary>
+    ''' <param name="sender">イベント発生オブジェクト</param>
+    ''' <param name="e">イベント引数</param>
+    ''' <remarks></remarks>
     Private Sub Form_Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+
+        '画面の大きさとテーブルの位置
+        ScreenData.Client = New Size(340, 480)
+        ScreenData.Table = New Point(64, 416)
+
+        'メニューは F5 まで隠す　PicScreen はメニューの下を埋める
+        MenuStrip1.Visible = False
+        PicScreen.Dock = DockStyle.Fill
+        ClientSize = ScreenData.Client
+
+        '共通情報
+        MouseData = New Mouse
+        MouseData.Initialize()
+        OpHint = New OperationHint
+
+        'FPS制御
+        myFRC = New FrameRateController
+
+        'PML
+        myPmlGame = New PML_Engine.Core
+        With myPmlGame
+            .Add(New PML_Engine.Pack("OPENING", "f/n=,16,b:c/rgb=255,69,0:a=center,center:l=170,200:p=0:f/n=,9:c/rgb=64,64,64:l=170,236:p=1", _
+                                     New PML_Engine.Note("selridor", "a cup-noodle time attack"), PML_Engine.DirectMask.MaskOff, False))
+            .Add(New PML_Engine.Pack("TITLE", "f/n=,16,b:c/rgb=255,69,0:a=center,top:l=170,212:p=0:f/n=,9:c/rgb=64,64,64:l=170,240:p=1:l=170,290:p=2", _
+                                     New PML_Engine.Note("selridor", "a cup-noodle time attack", "left button: start / right button: quit"), PML_Engine.DirectMask.MaskOff, False))
+            .Add(New PML_Engine.Pack("START", "f/n=,,b:c/rgb=255,69,0:a=center,center:l=170,240:call=COUNTDOWN", _
+                                     New PML_Engine.Note(""), PML_Engine.DirectMask.MaskOff, False))
+            .Add(New PML_Engine.Pack("COUNTDOWN", "f=,3:p/n=0", _
+                                     New PML_Engine.Note("3", "2", "1"), PML_Engine.DirectMask.MaskOff, False))
+            .Add(New PML_Engine.Pack("TIME", "f/n=,12,b:c/rgb=32,32,32:a=:l=238,4:p/nr=0,1,2:p/nr=1:p/nr=0,3,2:p/nr=1:p/nr=0,5,2:p/nr=2:p/nr=0,7,3", _
+                                     New PML_Engine.Note("000000000", ":", "."), PML_Engine.DirectMask.MaskOff, False))
+            .Add(New PML_Engine.Pack("FPS", "f/n=:c/rgb=128,128,128:a=right,bottom:l=338,478:p=0", _
+                                     New PML_Engine.Note("0fps"), PML_Engine.DirectMask.MaskOff, False))
+            .Add(New PML_Engine.Pack("RESULT", "f/n=,10:c/rgb=64,64,64:a=:l=48,144:p=0:l=48,192:p=2:f/n=,16,b:c/rgb=32,32,32:a=right:l=322,146:p=1:l=322,194:p=3:f/n=,9,b:c/rgb=255,69,0:a=:l=48,208:p=4", _
+                                     New PML_Engine.Note("TIME", "", "BEST", "", ""), PML_Engine.DirectMask.MaskOff, False))
+            .Add(New PML_Engine.Pack("MESSAGE", "f/n=,16,b:c/rgb=255,69,0:a=center,top:l=170,64:p=0:f/n=,9:c/rgb=64,64,64:l=170,100:p=1", _
+                                     New PML_Engine.Note("", ""), PML_Engine.DirectMask.MaskOff, False))
+            .Add(New PML_Engine.Pack("FOOTER2", "f/n=,9:c/rgb=64,64,64:a=center,top:l=170,232:p=0", _
+                                     New PML_Engine.Note("click to return to the title"), PML_Engine.DirectMask.MaskOff, False))
+            .Add(New PML_Engine.Pack("QUIT", "f/n=,16,b:c/rgb=64,64,64:a=center,center:l=170,240:p=0", _
+                                     New PML_Engine.Note("see you again"), PML_Engine.DirectMask.MaskOff, False))
+        End With
+
+        'ゲームの部品
+        myCup = New Cup
+        myEater = New Eater(myCup)
+        myPot = New Pot
+        myTimer = New Timer_3min
+        myKaminariMon = New KaminariMon
+
+        'デバッグフォーム（F5 まで隠す）
+        FormDebug = New Form_Debug
+        FormDebug.Owner = Me
+
+        '制限時間を決めてからベストタイムを読む
+        Postponement = New TimeSpan(0, 10, 0)
+        Call FileReader()
     End Sub
+
+    ''' <summary>
+    ''' タイトル
+    ''' </summary>
+    ''' <remarks></remarks>
     Private Sub Title()
+
+        '雷門
+        With myKaminariMon
+            .Clear()
+            .Add(New KaminariMon.DataCapsule(KaminariMon.TypeIndex.Ring, New Point(170, 124), 0.62, 0.7, 0.002, 1, True))
+            .Add(New KaminariMon.DataCapsule(KaminariMon.TypeIndex.Piece, New Point(40, 420), 0.5, 1.5, 0.02, -4, True))
+            .Add(New KaminariMon.DataCapsule(KaminariMon.TypeIndex.Piece, New Point(300, 420), 0.5, 1.5, 0.02, 4, True))
+        End With
+
+        'OpHint 左押しで開始，右押しで終了
+        With OpHint
+            .HintWithCursor = False
+            .HintLocate = New Point(154, 310)
+            .ActionShow.Clear()
+            .ActionShow.Enqueue(OperationHint.ActionBit.LPush)
+            .ActionShow.Enqueue(OperationHint.ActionBit.RPush)
+            .Interval = 15
+            .Enabled = True
+        End With
+
+        'FPS制御初期化
+        myFRC.Wait_Initialize(30)
+        myFRC.FrameRate_initialize()
+        Do Until Status <> GameStatusNo.Title
+            PicScreen.Refresh()
+
+            myFRC.FrameRate_Counter()
+            myFRC.Wait()
+        Loop
+
+        myKaminariMon.Clear()
+        OpHint.Enabled = False
     End Sub
+
+    ''' <summary>
+    ''' ゲームプレイ
+    ''' </summary>
+    ''' <remarks></remarks>
     Private Sub Game_Play()
+
+        '新しいゲーム
+        MouseData.Initialize()
+        myCup.Initialize()
+        myEater.Initialize()
+        myPot.Initialize()
+        myTimer.Initialize()
+        With OpHint
+            .Enabled = False
+            .HintWithCursor = True
+            .HintLocate = New Point(16, 8)
+        End With
+        StartTime = Now
+        LimitTime = StartTime + Postponement
+
+        'ゲーム背景
+        PicScreen.BackgroundImage = BackPage.Bmp
+
+        'FPS制御初期化
+        myFRC.Wait_Initialize(30)
+        myFRC.FrameRate_initialize()
+        Do Until Status <> GameStatusNo.Playing
+            'マウス位置
+            MouseData(Mouse.PositionKey.Master) = PicScreen.PointToClient(MousePosition)
+
+            Call Game_Behaving()
+
+            'カーソル
+            If MouseData.GetCursorChangeFlag Then PicScreen.Cursor = MouseData.Cursor
+
+            PicScreen.Refresh()
+
+            myFRC.FrameRate_Counter()
+            myFRC.Wait()
+        Loop
+
+        PicScreen.BackgroundImage = Nothing
+        PicScreen.Cursor = Cursors.Default
+        OpHint.Enabled = False
     End Sub
+
+    ''' <summary>
+    ''' ゲームプレイ中の 1 フレーム　部品を動かして受け渡す
+    ''' </summary>
+    ''' <remarks></remarks>
+    Private Sub Game_Behaving()
+
+        myCup.Action()
+        myCup.Behaving()
+        myEater.Behaving()
+        myPot.Behaving()
+        myTimer.Behaving()
+
+        With myCup.myNoodles.mySoup
+            'カップが中央に着いたらポットを呼ぶ
+            If myCup.Status = Cup.CupStatus.Taiki AndAlso myCup.Partner = Cup.Name.Nothing AndAlso Not myPot.Complete Then
+                myCup.Partner = Cup.Name.Pot
+                myPot.Status = Pot.StatusNo.Slide
+            End If
+
+            'お湯の受け渡し
+            .InHotWater = myPot.OutHotWater
+            myPot.SoupHeight = .Quantity.Percent
+            If .Quantity.Percent > 99 Then myPot.Complete = True
+
+            'ポットが去ったらタイマーを呼ぶ
+            If myPot.Status = Pot.StatusNo.Nothing AndAlso myCup.Partner = Cup.Name.Pot Then
+                myCup.Partner = Cup.Name.Timer
+                myTimer.Status = Timer_3min.StatusNo.Slide
+            End If
+
+            '3分間
+            .UnFreezeDryProgress = myTimer.Progress
+            myCup.myNaruto.UnFreezeDryProgress = myTimer.Progress
+
+            'タイマーが去ったら食べる人が出る
+            If myTimer.Status = Timer_3min.StatusNo.Nothing AndAlso myCup.Partner = Cup.Name.Timer Then
+                myCup.Partner = Cup.Name.Nothing
+                myEater.myHuman.Status = HumanBody.StatusNo.Dasu
+            End If
+        End With
+
+        '時間
+        NowTime = Date.MinValue + (Now - StartTime)
+        If Now > LimitTime OrElse myCup.Status = Cup.CupStatus.Nothing Then
+            Status = GameStatusNo.Ending
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' ゲーム終了　クリアかゲームオーバーかを決める
+    ''' </summary>
+    ''' <remarks></remarks>
     Private Sub Ending()
+        Dim PlayTime As TimeSpan = NowTime - Date.MinValue
+
+        With myCup
+            If .Status = Cup.CupStatus.Nothing AndAlso .myNoodles.mySoup.Quantity.Value = 0 AndAlso _
+               .myNaruto.Status = Naruto.StatusNo.Nothing AndAlso PlayTime <= Postponement Then
+                'クリア
+                With myPmlGame("RESULT")
+                    .Text(1) = PlayTime.ToString("hh\:mm\:ss\.fff")
+                    .Text(4) = IIf(PlayTime < BestTime, "NEW RECORD", "")
+                    If PlayTime < BestTime Then
+                        BestTime = PlayTime
+                        NewRecode = True
+                    End If
+                    .Text(3) = BestTime.ToString("hh\:mm\:ss\.fff")
+                End With
+                myPmlGame("MESSAGE").Text(0) = "Thank you for the meal!"
+                myPmlGame("MESSAGE").Text(1) = "the cup went away empty"
+                Status = GameStatusNo.Result1
+            Else
+                'ゲームオーバー
+                myPmlGame("MESSAGE").Text(0) = "GAME OVER"
+                myPmlGame("MESSAGE").Text(1) = IIf(.Status = Cup.CupStatus.Nothing, "the cup went away with food in it", "the time is up")
+                Status = GameStatusNo.GameOver1
+            End If
+        End With
+
+        '雷門とクリックの案内
+        myKaminariMon.Add(New KaminariMon.DataCapsule(KaminariMon.TypeIndex.Ring, New Point(170, 380), 0.3, 0.4, 0.01, 2, True))
+        With OpHint
+            .HintWithCursor = False
+            .HintLocate = New Point(154, 260)
+            .ActionShow.Clear()
+            .ActionShow.Enqueue(OperationHint.ActionBit.LPush)
+            .Enabled = True
+        End With
+
+        PicScreen.Refresh()
     End Sub
+
+    ''' <summary>
+    ''' プレビューの準備　各部品をプレビュー状態にしてページ全体に並べる
+    ''' </summary>
+    ''' <remarks></remarks>
     Private Sub Preview_Mode()
+
+        'カップ，蓋，なると，スチーム，雑巾
+        With myCup
+            .Status = Cup.CupStatus.Preview
+            .Position(Cup.PageIndex.Cup) = New Point(0, 0)
+            .Position(Cup.PageIndex.Lid) = New Point(0, 130)
+            .myNaruto.Status = Naruto.StatusNo.Preview
+            .myNaruto.Position = New Point(130, 130)
+            .mySteam.Status = Steam.StatusNo.Preview
+            .mySteam.Position = New Point(230, 0)
+            .myNoodles.mySoup.myFloorcloth.Status = Floorcloth.StatusNo.Preview
+            .myNoodles.mySoup.myFloorcloth.NewDrop()
+        End With
+
+        'ポット
+        myPot.Status = Pot.StatusNo.Preview
+        myPot.Position = New Point(0, 0)
+
+        'タイマー
+        myTimer.Status = Timer_3min.StatusNo.Preview
+        myTimer.Position = New Point(0, 0)
+
+        '唇　歯　舌　お箸
+        myEater.myHuman.Status = HumanBody.StatusNo.Preview
+        myEater.myHuman.Position = New Point(0, 0)
+        myEater.myHasi.Status = Hasi.StatusNo.Preview
+        myEater.myHasi.Position = New Point(0, 360)
+
+        '麺と温度計
+        myCup.myNoodles.Preview()
+        myCup.myNoodles.myThermometer.Status = Thermometer.StatusNo.Preview
+        myCup.myNoodles.myThermometer.Position = New Point(140, 0)
+
+        '雷門と案内
+        myKaminariMon.Status = KaminariMon.StatusNo.Preview
+        OpHint.HintWithCursor = False
+        OpHint.Enabled = True
+
+        Status = GameStatusNo.Preview
+        PicScreen.Refresh()
     End Sub
 
     ''' <summary>

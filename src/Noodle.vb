@@ -263,6 +263,10 @@ Public Class Noodle
     Private ScrollPosition As Integer	'下に余分とっておく(timesの結果の4倍)
     Private Connect As Boolean			'シープの下と繋がっているか
 
+    Public Sub New()
+        Me.Make()
+    End Sub
+
     Private Sub Make()
         Randomize()
         GrpPage.Bmp = New Bitmap(15, 632)

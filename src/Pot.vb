@@ -123,6 +123,186 @@ Public Class Pot
 #End Region
 
 
+    Public Sub New()
+        '-----
+        '停止位置
+        '-----
+        ' The stream leaves the spout at Y + &H59 and runs &H94 - SoupHeight px, so it meets the
+        ' soup (the cup's top + &H74 - Percent) when the pot stops 121 px above the cup's top,
+        ' which stands &H7A tall on the table.
+        PotData.StopY = CommonInfo.ScreenData.Table.Y - &H7A + &H74 - (&H59 + &H94)
+
+        '-----
+        '完了サイン
+        '-----
+        ' An up arrow by the pot's right side, near the handle, says the pot can be carried up and
+        ' away. It rises while it blinks.
+        Me.mySign = New ActionSign
+        Me.mySign.Add("Finish", New ActionSign.DataCapsule_Arrow_Straight( _
+                      New ActionSign.DataCapsule_Arrow_Straight.PointParameter( _
+                          New Point(CommonInfo.ScreenData.Client.Width - &H8, PotData.StopY + &H80), New Point(0, -2)), _
+                      New ActionSign.DataCapsule_Arrow_Straight.PointParameter( _
+                          New Point(CommonInfo.ScreenData.Client.Width - &H8, PotData.StopY + &H30), New Point(0, -2)), _
+                      Color.Orange, 6, False))
+
+        Call Me.Make()
+    End Sub
+    ''' <summary>
+    ''' The art fits HoverArea and Draw: the hot-water window at x &H3C..&H5F, y &H4C..&HCF, the
+    ''' pressure window at x &H62..&H85, y &H8C..&HCF, the switch at x &H9E..&HA8 on the top edge,
+    ''' the spout's mouth at (9, &H59), and the handle's hinge at (&H82, &H44).
+    ''' </summary>
+    Private Sub Make()
+        Dim Path As New Drawing2D.GraphicsPath
+        Dim Shade As Drawing2D.LinearGradientBrush
+        Dim Blend As New Drawing2D.ColorBlend
+        Blend.Colors = New Color() {Color.DarkGray, Color.WhiteSmoke, Color.Gray}
+        Blend.Positions = New Single() {0.0!, 0.35!, 1.0!}
+        '-----
+        '鍋本体
+        '-----
+        With GrpPage(PageIndex.Pot)
+            .Bmp = New Bitmap(&HB0, &HD8)
+            .Grp = Graphics.FromImage(.Bmp)
+            .Grp.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+
+            '注ぎ口
+            ' From the head's left side down to the mouth at x 9..&H17, y &H59.
+            With Path
+                .AddLine(&H2A, &H12, &H16, &H14)
+                .AddBezier(&H16, &H14, &HC, &H16, &H8, &H1E, &H8, &H2A)
+                .AddLine(&H8, &H2A, &H8, &H58)
+                .AddLine(&H18, &H58, &H18, &H2C)
+                .AddBezier(&H18, &H2C, &H18, &H28, &H1C, &H26, &H22, &H26)
+                .AddLine(&H22, &H26, &H2A, &H26)
+                .CloseFigure()
+            End With
+            .Grp.FillPath(Brushes.Gray, Path)
+            .Grp.DrawPath(Pens.DimGray, Path)
+            .Grp.FillRectangle(Brushes.Black, &H9, &H56, &HE, &H3)
+
+            '胴
+            Path.Reset()
+            With Path
+                .AddArc(&H22, &H28, &H20, &H20, 180, 90)
+                .AddArc(&H8B, &H28, &H20, &H20, 270, 90)
+                .AddArc(&H8B, &HB5, &H20, &H20, 0, 90)
+                .AddArc(&H22, &HB5, &H20, &H20, 90, 90)
+                .CloseFigure()
+            End With
+            Shade = New Drawing2D.LinearGradientBrush(New Point(&H22, 0), New Point(&HAC, 0), Color.White, Color.White)
+            Shade.InterpolationColors = Blend
+            .Grp.FillPath(Shade, Path)
+            .Grp.DrawPath(Pens.DimGray, Path)
+
+            '頭
+            ' The pump head; the push button rises from its flat top at x &H58..&H78.
+            Path.Reset()
+            With Path
+                .AddArc(&H28, &H8, &H18, &H18, 180, 90)
+                .AddArc(&H92, &H8, &H18, &H18, 270, 90)
+                .AddLine(&HAA, &H2E, &H28, &H2E)
+                .CloseFigure()
+            End With
+            .Grp.FillPath(New Drawing2D.LinearGradientBrush(New Point(0, &H8), New Point(0, &H2E), Color.Gray, Color.DimGray), Path)
+            .Grp.DrawPath(Pens.Black, Path)
+
+            'スイッチ
+            .Grp.FillRectangle(Brushes.Red, &H9F, &H1, &H8, &H7)
+            .Grp.DrawRectangle(Pens.DarkRed, &H9F, &H1, &H8, &H7)
+
+            '湯量窓
+            ' Draw fills the meter over x &H3E..&H5E, y &H4E..&HCE.
+            .Grp.FillRectangle(New SolidBrush(Color.FromArgb(&HFF203040)), &H3E, &H4E, &H20, &H80)
+            .Grp.DrawRectangle(New Pen(Color.Black, 2.0!), &H3D, &H4D, &H22, &H82)
+            For Y As Integer = &H4E To &HCE Step &H10
+                .Grp.DrawLine(Pens.LightGray, &H58, Y, &H5D, Y)
+            Next
+
+            '火力窓
+            ' Draw fills the meter over x &H64..&H84, y &H8D..&HCE.
+            .Grp.FillRectangle(New SolidBrush(Color.FromArgb(&HFF302020)), &H64, &H8D, &H20, &H41)
+            .Grp.DrawRectangle(New Pen(Color.Black, 2.0!), &H63, &H8C, &H22, &H43)
+        End With
+
+        '-----
+        '押しボタン
+        '-----
+        ' Draw puts it at (&H58, 6 - 16 + heat \ 4) under the pot, so the cap stands above the
+        ' head when cold and sinks into it as the heat rises.
+        With GrpPage(PageIndex.PushButton)
+            .Bmp = New Bitmap(&H20, &H18)
+            .Grp = Graphics.FromImage(.Bmp)
+            .Grp.FillRectangle(Brushes.Gray, &H8, &H6, &H10, &H12)
+            .Grp.DrawRectangle(Pens.DimGray, &H8, &H6, &HF, &H11)
+            .Grp.FillRectangle(Brushes.OrangeRed, 0, 0, &H20, &H8)
+            .Grp.DrawRectangle(Pens.DarkRed, 0, 0, &H1F, &H7)
+        End With
+
+        '-----
+        '取っ手
+        '-----
+        ' The hinge ring around (16, 16), where HoverArea catches it, and the grip running right.
+        With GrpPage(PageIndex.Handle)
+            .Bmp = New Bitmap(&H40, &H20)
+            .Grp = Graphics.FromImage(.Bmp)
+            .Grp.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+            Path.Reset()
+            With Path
+                .AddArc(&H5, &H5, &H16, &H16, 135, 270)
+                .AddArc(&H32, &HB, &HA, &HA, 270, 180)
+                .CloseFigure()
+            End With
+            .Grp.FillPath(Brushes.DimGray, Path)
+            .Grp.DrawPath(Pens.Black, Path)
+            .Grp.FillEllipse(Brushes.Silver, &HC, &HC, &H8, &H8)
+            .Grp.DrawEllipse(Pens.Black, &HC, &HC, &H8, &H8)
+        End With
+
+        '-----
+        '湯
+        '-----
+        ' Draw copies &H94 - SoupHeight rows from CopyTop 0..15, so the stream is &H94 + 16 tall;
+        ' its highlights repeat every 16 px, so the scroll has no seam.
+        With GrpPage(PageIndex.HotWater)
+            .Bmp = New Bitmap(&HE, &HA4)
+            .Grp = Graphics.FromImage(.Bmp)
+            .Grp.FillRectangle(New SolidBrush(Color.FromArgb(Soup.HotWaterColor)), 1, 0, &HC, &HA4)
+            .Grp.DrawLine(Pens.LightBlue, 1, 0, 1, &HA3)
+            .Grp.DrawLine(Pens.LightBlue, &HC, 0, &HC, &HA3)
+            For Y As Integer = 0 To &HA4 - 1 Step &H10
+                .Grp.DrawLine(Pens.White, 4, Y, 4, Y + 6)
+                .Grp.DrawLine(Pens.White, 9, Y + 8, 9, Y + 13)
+            Next
+        End With
+
+        Path.Dispose()
+    End Sub
+    ''' <summary>
+    ''' A new game: off screen above the top edge with the stream over the screen center, empty,
+    ''' cold and not complete. Form_Main sets Slide to bring it down to StopY.
+    ''' </summary>
+    Public Sub Initialize()
+        _Status = StatusNo.Nothing
+        _Position = New Point(CommonInfo.ScreenData.Client.Width \ 2 - &H10, -GrpPage(PageIndex.Pot).Bmp.Height)
+        _SoupHeight = 0
+        With PotData
+            .CatchY = 0
+            .PressureGauge = 0
+            ._CompleteFlag = False
+        End With
+        With HotWater
+            .Gauge = 0
+            .SeesawButton.Clear()
+            .AddCounter = 0
+            .OutFlag = False
+            ._OutValue = 0
+            .CopyTop = 0
+        End With
+        mySign("Finish") = False
+        mySign.Blink("Finish") = False
+    End Sub
+
     Public Sub Behaving()
         Dim HoveredArea As AreaNo, Delta As Integer
         ' The hit test runs every tick, even while the pot is held or moving.
@@ -312,7 +492,7 @@ Public Class Pot
                 ' is clamped to 0..PressureMax.
                 If Delta = 0 Then
                 Else
-                    PotData.PressureGauge -= Delta \ 120 * 4
+                    PotData.PressureGauge -= (Delta \ 120) * 4
                     If PotData.PressureGauge > PressureMax Then
                         PotData.PressureGauge = PressureMax
                     End If

@@ -87,6 +87,10 @@ Public Class Soup
     Public Const HotWaterColor As Integer = -1358888961
     Private Const SoupColor As Integer = -7319296
 
+    Public Sub New()
+        myFloorcloth = New Floorcloth
+    End Sub
+
     Public Sub Initialize()
         _Status = StatusNo.[Nothing]
         _UnFreezeDry = 0
@@ -233,12 +237,31 @@ Public Class Soup
     End Sub
 
     ''' <summary>
+    ''' The liquid rises Percent px from the inner bottom, Position.Y + 116, GetHalfWidth wide on
+    ''' each side of the screen center, the X that Action measures presses from.
+    ''' </summary>
+    Public Sub Draw(ByVal Grp As Graphics)
+        Select Case _Status
+            Case StatusNo.Show, StatusNo.Hasamu, StatusNo.Hanasu
+                Dim Bottom As Integer = _Position.Y + 116
+                Dim CenterX As Integer = CommonInfo.ScreenData.Client.Width \ 2
+                ' The sides widen up to depth 100 and rise straight above it, so the outline
+                ' bends there.
+                Dim Bend As Integer = Math.Min(_Quantity.Percent, 100)
+                Dim Outline() As Point = {New Point(CenterX - GetHalfWidth(0), Bottom), _
+                                          New Point(CenterX - GetHalfWidth(Bend), Bottom - Bend), _
+                                          New Point(CenterX - GetHalfWidth(_Quantity.Percent), Bottom - _Quantity.Percent), _
+                                          New Point(CenterX + GetHalfWidth(_Quantity.Percent), Bottom - _Quantity.Percent), _
+                                          New Point(CenterX + GetHalfWidth(Bend), Bottom - Bend), _
+                                          New Point(CenterX + GetHalfWidth(0), Bottom)}
+                Grp.FillPolygon(New SolidBrush(NowColor), Outline)
+        End Select
+    End Sub
+
+    ''' <summary>
     ''' VB True is -1, so this clamps Hi to 0 to 100. The result grows from 32 at the bottom to 48;
     ''' for example, 60 gives 42.
     ''' </summary>
-    Public Sub Draw(ByVal Grp As Graphics)
-    End Sub
-
     Public Function GetHalfWidth(ByVal Hi As Integer) As Byte
         Hi = (0 - Hi) * (Hi > 0) + (Hi > 100) * (Hi - 100)
         Return 32 + Hi \ 6

@@ -18,6 +18,32 @@ Public Class Steam
     Private _Position As Point
     Private Height As Integer, HalfWidth As Integer
 
+    Public Sub New()
+        ' A plain wisp: two wavy white strands in a faint blue haze, fading toward the top. Draw stretches it to Height, up
+        ' to 256 px, so it rises tall and thin.
+        GrpPage.Bmp = New Bitmap(48, 128)
+        GrpPage.Grp = Graphics.FromImage(GrpPage.Bmp)
+        With GrpPage.Grp
+            .SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+            Dim Wisp As New Drawing2D.GraphicsPath
+            Wisp.AddBezier(New Point(18, 127), New Point(6, 100), New Point(30, 80), New Point(18, 60))
+            Wisp.AddBezier(New Point(18, 60), New Point(8, 42), New Point(26, 22), New Point(16, 2))
+            Wisp.StartFigure()
+            Wisp.AddBezier(New Point(30, 127), New Point(42, 100), New Point(20, 80), New Point(32, 60))
+            Wisp.AddBezier(New Point(32, 60), New Point(42, 42), New Point(24, 22), New Point(34, 2))
+            .DrawPath(New Pen(New Drawing2D.LinearGradientBrush(New Point(0, 128), New Point(0, 0), _
+                                                                Color.FromArgb(96, Color.LightSteelBlue), Color.FromArgb(0, Color.LightSteelBlue)), 11.0!), Wisp)
+            .DrawPath(New Pen(New Drawing2D.LinearGradientBrush(New Point(0, 128), New Point(0, 0), _
+                                                                Color.FromArgb(224, Color.White), Color.FromArgb(32, Color.White)), 4.0!), Wisp)
+            Wisp.Dispose()
+        End With
+
+        ' Matrix33 scales alpha; Launch and Behaving set it.
+        GrpPage.M = New ColorMatrix
+        GrpPage.Attr = New ImageAttributes
+        HalfWidth = GrpPage.Bmp.Width \ 2
+    End Sub
+
     Public Sub Initialize()
         _Status = StatusNo.Nothing
     End Sub

@@ -307,7 +307,7 @@ Partial Public Class Timer_3min
                         Radian *= 2
                         ' Stops at SetTimer instead of overshooting, and raises the finish sign
                         ' only once.
-                        If Math.Abs(SetTimer - TimerData.Counter) < Radian Then
+                        If Math.Abs(SetTimer - TimerData.Counter) <= Radian Then
                             TimerData.Counter = SetTimer
                             If mySign("Finish") = False Then
                                 mySign("Finish") = True
@@ -431,7 +431,7 @@ Partial Public Class Timer_3min
                 Next
                 ' Picks half of the ring bitmap. Not on the Boolean gives 0 while waiting, the
                 ' left half, and 1 otherwise, the right half.
-                Grp.DrawImage(GrpPage(PageIndex.Ring).Bmp, _Position.X + 57, _Position.Y - 6, New Rectangle(GrpPage(PageIndex.Ring).Bmp.Size.Width \ 2 * -(Not (Status = StatusNo.Taiki)), 0, GrpPage(PageIndex.Ring).Bmp.Size.Width \ 2, GrpPage(PageIndex.Ring).Bmp.Size.Height), GraphicsUnit.Pixel) '大歯車のベルト
+                Grp.DrawImage(GrpPage(PageIndex.Ring).Bmp, _Position.X + 57, _Position.Y - 6, New Rectangle((GrpPage(PageIndex.Ring).Bmp.Size.Width \ 2) * -(Not (Status = StatusNo.Taiki)), 0, GrpPage(PageIndex.Ring).Bmp.Size.Width \ 2, GrpPage(PageIndex.Ring).Bmp.Size.Height), GraphicsUnit.Pixel) '大歯車のベルト
                 Grp.TranslateTransform(_Position.X + TimerData.Center.Width, _Position.Y + TimerData.Center.Height) '振子レール
                 Grp.RotateTransform(PendulumData.RailAngle)
                 Grp.DrawImage(GrpPage(PageIndex.Rail).Bmp, -4, -4)

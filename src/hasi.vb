@@ -104,7 +104,30 @@ Public Class Hasi
     '-------------
     'パブリック関数
     '-------------
+    Public Sub New()
+        Make()
+        _Status = StatusNo.Hide
+    End Sub
     Public Sub Behaving()
+        ' Static keeps the pointer's last Y between ticks. Following is False while hidden, so the
+        ' first shown tick only takes the pointer's Y and moves nothing.
+        Static BeforeY As Integer, Following As Boolean
+        _MoveValue = 0
+        If _Status = StatusNo.Show Then
+            Dim MouseY As Integer = CommonInfo.MouseData(Mouse.PositionKey.Master).Y
+            If Following Then
+                Dim Y As Integer = _Position.Y + (MouseY - BeforeY)
+                If Y < Limit.Top Then Y = Limit.Top
+                If Y > Limit.Bottom Then Y = Limit.Bottom
+                ' Up is positive, since screen Y grows downward.
+                _MoveValue = _Position.Y - Y
+                _Position.Y = Y
+            End If
+            BeforeY = MouseY
+            Following = True
+        Else
+            Following = False
+        End If
     End Sub
     Public Sub Draw(ByVal Grp As Graphics)
         ' Static is kept between calls, so each Show draw alternates the tilt.

@@ -11,6 +11,10 @@ Public Class Core
     Private _Debug As Boolean
     Private _TraceData As String
 
+    Public Sub New()
+        _OrderList = New List(Of String)
+        _PackList = New Hashtable
+    End Sub
     Public WriteOnly Property Target() As Graphics
         Set(ByVal Value As Graphics)
             _Target = Value
