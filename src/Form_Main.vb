@@ -617,7 +617,7 @@ Public Class Form_Main
                                      New PML_Engine.Note(""), PML_Engine.DirectMask.MaskOff, False))
             .Add(New PML_Engine.Pack("COUNTDOWN", "f=,3:p/n=0", _
                                      New PML_Engine.Note("3", "2", "1"), PML_Engine.DirectMask.MaskOff, False))
-            .Add(New PML_Engine.Pack("TIME", "f/n=,12,b:c/rgb=32,32,32:a=:l=238,4:p/nr=0,1,2:p/nr=1:p/nr=0,3,2:p/nr=1:p/nr=0,5,2:p/nr=2:p/nr=0,7,3", _
+            .Add(New PML_Engine.Pack("TIME", "f/n=,12,b:c/rgb=32,32,32:a=:l=226,4:p/nr=0,1,2:p/nr=1:p/nr=0,3,2:p/nr=1:p/nr=0,5,2:p/nr=2:p/nr=0,7,3", _
                                      New PML_Engine.Note("000000000", ":", "."), PML_Engine.DirectMask.MaskOff, False))
             .Add(New PML_Engine.Pack("FPS", "f/n=:c/rgb=128,128,128:a=right,bottom:l=338,478:p=0", _
                                      New PML_Engine.Note("0fps"), PML_Engine.DirectMask.MaskOff, False))
@@ -845,7 +845,7 @@ Public Class Form_Main
 
         'ポット
         myPot.Status = Pot.StatusNo.Preview
-        myPot.Position = New Point(0, 0)
+        myPot.Position = New Point(0, 16)
 
         'タイマー
         myTimer.Status = Timer_3min.StatusNo.Preview
@@ -865,6 +865,7 @@ Public Class Form_Main
         '雷門と案内
         myKaminariMon.Status = KaminariMon.StatusNo.Preview
         OpHint.HintWithCursor = False
+        OpHint.HintLocate = New Point(0, 252)
         OpHint.Enabled = True
 
         Status = GameStatusNo.Preview
