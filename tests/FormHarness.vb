@@ -13,6 +13,46 @@ Public Module FormHarness
         Return f
     End Function
 
+    ''' <summary>The program started as the start starts it, on its own thread; returns once it has loaded.</summary>
+    Public Function Running(ByRef UI As Thread) As Form_Main
+        Dim f As Form_Main = Nothing
+        Dim ready As New ManualResetEvent(False)
+        UI = New Thread(Sub()
+                            f = New Form_Main
+                            AddHandler f.Load, Sub() ready.Set()
+                            Application.Run(f)
+                        End Sub)
+        UI.SetApartmentState(ApartmentState.STA)
+        UI.Start()
+        Assert.True(ready.WaitOne(20000))
+        Return f
+    End Function
+
+    Public Function Eventually(ByVal condition As Func(Of Boolean), ByVal seconds As Integer) As Boolean
+        Dim limit As Date = Now.AddSeconds(seconds)
+        Do Until condition() OrElse Now > limit
+            Thread.Sleep(20)
+        Loop
+        Return condition()
+    End Function
+
+    Public Function WaitFor(ByVal f As Form_Main, ByVal state As String, ByVal seconds As Integer) As Boolean
+        Return Eventually(Function() Status(f) = state, seconds)
+    End Function
+
+    ''' <summary>A click on the running program's screen.</summary>
+    Public Sub ClickOn(ByVal f As Form_Main, ByVal button As MouseButtons)
+        f.Invoke(Sub()
+                     Raise(Screen(f), "OnMouseDown", Click(button))
+                     Raise(Screen(f), "OnMouseUp", Click(button))
+                 End Sub)
+    End Sub
+
+    ''' <summary>A key released on the running program's form.</summary>
+    Public Sub KeyOn(ByVal f As Form_Main, ByVal code As Keys)
+        f.Invoke(Sub() Raise(f, "OnKeyUp", New KeyEventArgs(code)))
+    End Sub
+
     ''' <summary>Sets up a new game as Game_Play does on entry, without its frame loop.</summary>
     Public Sub NewGame(ByVal f As Form_Main)
         CommonInfo.MouseData.Initialize()

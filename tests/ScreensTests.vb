@@ -3,37 +3,10 @@
 ''' </summary>
 Public Class ScreensTests
 
-    Private Shared Function Eventually(ByVal condition As Func(Of Boolean), ByVal seconds As Integer) As Boolean
-        Dim limit As Date = Now.AddSeconds(seconds)
-        Do Until condition() OrElse Now > limit
-            Thread.Sleep(20)
-        Loop
-        Return condition()
-    End Function
-
-    Private Shared Function WaitFor(ByVal f As Form_Main, ByVal status As String, ByVal seconds As Integer) As Boolean
-        Return Eventually(Function() FormHarness.Status(f) = status, seconds)
-    End Function
-
-    Private Shared Sub ClickOn(ByVal f As Form_Main, ByVal button As MouseButtons)
-        f.Invoke(Sub()
-                     FormHarness.Raise(FormHarness.Screen(f), "OnMouseDown", FormHarness.Click(button))
-                     FormHarness.Raise(FormHarness.Screen(f), "OnMouseUp", FormHarness.Click(button))
-                 End Sub)
-    End Sub
-
     <Fact>
     Public Sub OpeningTitleCountdownPlayEscapeAndQuit()
-        Dim f As Form_Main = Nothing
-        Dim ready As New ManualResetEvent(False)
-        Dim ui As New Thread(Sub()
-                                 f = New Form_Main
-                                 AddHandler f.Load, Sub() ready.Set()
-                                 Application.Run(f)
-                             End Sub)
-        ui.SetApartmentState(ApartmentState.STA)
-        ui.Start()
-        Assert.True(ready.WaitOne(20000))
+        Dim ui As Thread = Nothing
+        Dim f As Form_Main = FormHarness.Running(ui)
 
         ' The opening plays until a click skips it to the title, which shows its decoration and hint.
         Assert.True(WaitFor(f, "Opening", 5))
@@ -49,7 +22,7 @@ Public Class ScreensTests
         Assert.NotNull(FormHarness.Screen(f).BackgroundImage)
 
         ' Escape in play returns to the title; a right click there quits after the QUIT screen.
-        f.Invoke(Sub() FormHarness.Raise(f, "OnKeyUp", New KeyEventArgs(Keys.Escape)))
+        KeyOn(f, Keys.Escape)
         Assert.True(WaitFor(f, "Title", 5))
         ClickOn(f, MouseButtons.Right)
         Assert.True(WaitFor(f, "Stop", 5))
