@@ -13,11 +13,7 @@ Public Class CupPotTests
     Private Shared ReadOnly PressureGauge As New Point(270, 350)
 
     Public Sub New()
-        CommonInfo.ScreenData.Client = New Size(340, 480)
-        CommonInfo.ScreenData.Table = New Point(64, 416)
-        CommonInfo.MouseData = New Mouse
-        CommonInfo.MouseData.Initialize()
-        CommonInfo.OpHint = New OperationHint
+        FormHarness.FreshCommonInfo()
         MyCup = New Cup
         MyPot = New Pot
         MyCup.Initialize()

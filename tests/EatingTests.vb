@@ -8,11 +8,7 @@ Public Class EatingTests
     Private Pointer As Point
 
     Public Sub New()
-        CommonInfo.ScreenData.Client = New Size(340, 480)
-        CommonInfo.ScreenData.Table = New Point(64, 416)
-        CommonInfo.MouseData = New Mouse
-        CommonInfo.MouseData.Initialize()
-        CommonInfo.OpHint = New OperationHint
+        FormHarness.FreshCommonInfo()
         MyCup = New Cup
         MyEater = New Eater(MyCup)
         MyCup.Initialize()

@@ -64,6 +64,16 @@ Public Module FormHarness
         SetField(f, "LimitTime", Now + CType(GetField(f, "Postponement"), TimeSpan))
     End Sub
 
+    ''' <summary>The shared state as Form_Main's Load makes it, for tests of the parts alone.</summary>
+    Public Sub FreshCommonInfo()
+        CommonInfo.ScreenData.Client = New Size(340, 480)
+        CommonInfo.ScreenData.Table = New Point(64, 416)
+        CommonInfo.MouseData = New Mouse
+        CommonInfo.MouseData.Initialize()
+        CommonInfo.OpHint = New OperationHint
+        CommonInfo.ShortCut = False
+    End Sub
+
     Public Function GetField(ByVal target As Object, ByVal name As String) As Object
         Return target.GetType().GetField(name, Flags).GetValue(target)
     End Function

@@ -10,12 +10,7 @@ Public Class TimerTests
     Private ReadOnly myTimer As Timer_3min
 
     Public Sub New()
-        CommonInfo.ScreenData.Client = New Size(340, 480)
-        CommonInfo.ScreenData.Table = New Point(64, 416)
-        CommonInfo.MouseData = New Mouse
-        CommonInfo.MouseData.Initialize()
-        CommonInfo.OpHint = New OperationHint
-        CommonInfo.ShortCut = False
+        FormHarness.FreshCommonInfo()
         myTimer = New Timer_3min
         myTimer.Initialize()
         ' Form_Main slides it in once the pot has gone.
