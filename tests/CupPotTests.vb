@@ -45,11 +45,7 @@ Public Class CupPotTests
     End Sub
 
     Private Sub Button(ByVal Down As Boolean, Optional ByVal Right As Boolean = False)
-        If Right Then
-            CommonInfo.MouseData.RightButton(Mouse.ButtomKey.Master) = Down
-        Else
-            CommonInfo.MouseData.LeftButton(Mouse.ButtomKey.Master) = Down
-        End If
+        FormHarness.SetButton(Down, Right)
     End Sub
 
     ''' <summary>The cup slides to the centre; Form_Main makes the pot its partner and slides it down.</summary>

@@ -74,6 +74,14 @@ Public Module FormHarness
         CommonInfo.ShortCut = False
     End Sub
 
+    Public Sub SetButton(ByVal Down As Boolean, Optional ByVal Right As Boolean = False)
+        If Right Then
+            CommonInfo.MouseData.RightButton(Mouse.ButtomKey.Master) = Down
+        Else
+            CommonInfo.MouseData.LeftButton(Mouse.ButtomKey.Master) = Down
+        End If
+    End Sub
+
     Public Function GetField(ByVal target As Object, ByVal name As String) As Object
         Return target.GetType().GetField(name, Flags).GetValue(target)
     End Function

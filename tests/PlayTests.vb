@@ -44,11 +44,7 @@ Public Class PlayTests
     End Sub
 
     Private Sub Button(ByVal Down As Boolean, Optional ByVal Right As Boolean = False)
-        If Right Then
-            CommonInfo.MouseData.RightButton(Mouse.ButtomKey.Master) = Down
-        Else
-            CommonInfo.MouseData.LeftButton(Mouse.ButtomKey.Master) = Down
-        End If
+        FormHarness.SetButton(Down, Right)
         Tick()
     End Sub
 
