@@ -205,9 +205,9 @@ Public Class Soup
             Case StatusNo.Show
                 If CommonInfo.MouseData.LeftButton(Mouse.ButtomKey.Noodle) Then
                     Dim MousePos As Point = CommonInfo.MouseData(Mouse.PositionKey.Noodle)
-                    ' A press counts only between the soup surface and the cup bottom, and within
-                    ' the cup's half width of the screen center.
-                    If MousePos.Y >= _Position.Y + 116 - _Quantity.Percent AndAlso _
+                    ' A press counts only while there is soup, between its surface and the cup
+                    ' bottom, and within the cup's half width of the screen center.
+                    If _Quantity.Percent > 0 AndAlso MousePos.Y >= _Position.Y + 116 - _Quantity.Percent AndAlso _
                         MousePos.Y <= _Position.Y + 116 Then
                         Dim X As Byte = GetHalfWidth(_Position.Y + 116 - MousePos.Y)
                         If Math.Abs(MousePos.X - CommonInfo.ScreenData.Client.Width \ 2) <= X Then
@@ -221,7 +221,7 @@ Public Class Soup
                             ' The depth below the surface is split into 7 bands, giving 8 at the
                             ' surface down to 1 at the bottom. With Percent 70, a press 25 px down
                             ' gives 8 - Int(3.4) = 5.
-                            _Catching.Line = 8 - Int((_Position.Y + 116 - MousePos.Y) / (_Quantity.Percent / 7) + 0.9)
+                            _Catching.Line = 8 - Int((MousePos.Y - (_Position.Y + 116 - _Quantity.Percent)) / (_Quantity.Percent / 7) + 0.9)
                             _Catching.Position = _Position + New Size(22, 116)
                         End If
                     End If

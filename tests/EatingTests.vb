@@ -53,9 +53,9 @@ Public Class EatingTests
         Assert.Equal(Cup.Name.Mouth, MyCup.Partner)
     End Sub
 
-    ''' <summary>Catches noodles near the surface, lifts them by Rise and lets go at (X, 405 - Rise).</summary>
+    ''' <summary>Catches noodles near the surface, lifts them by Rise and lets go at (X, 300 - Rise).</summary>
     Private Sub LiftAndRelease(ByVal Rise As Integer, ByVal X As Integer)
-        Pointer = New Point(170, 405)
+        Pointer = New Point(170, 300)
         Press(True)
         Assert.Equal(Noodles.StatusNo.Hasamu, MyCup.myNoodles.Status)
         Drag(X - 170, -Rise)
@@ -83,6 +83,36 @@ Public Class EatingTests
         ' Nothing pulling them in, they slide back out.
         Tick(40)
         Assert.Empty(Caught)
+    End Sub
+
+    <Fact>
+    Public Sub DeeperPressesCatchFewerStrandsAndAnEmptyCupCatchesNone()
+        ToTheMouth(70 * Soup.Soup1LineValue)
+        ' The surface is at 410 - 70 = 340: the press's depth below it picks the strands.
+        Dim PressY() As Integer = {341, 365, 409}, Strands() As Integer = {7, 5, 1}
+        For n As Integer = 0 To 2
+            Pointer = New Point(170, PressY(n))
+            Press(True)
+            Assert.Equal(Strands(n), Caught.Count)
+            Drag(0, -40)
+            Press(False)
+            Tick(30)
+            Assert.Empty(Caught)
+        Next
+
+        ' All the soup eaten: presses on the cup's bottom row catch nothing, and the naruto can still be grabbed.
+        Dim Q As Soup.QuantityParameter = MyCup.myNoodles.mySoup.Quantity
+        Q.Value = 0
+        MyCup.myNoodles.mySoup.Quantity = Q
+        For X As Integer = 140 To 200 Step 10
+            Pointer = New Point(X, 410)
+            Press(True)
+            Assert.Empty(Caught)
+            Press(False)
+        Next
+        Pointer = MyCup.myNaruto.Position
+        Press(True)
+        Assert.Equal(Naruto.StatusNo.Hasamu, MyCup.myNaruto.Status)
     End Sub
 
     <Fact>
