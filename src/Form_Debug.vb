@@ -6,9 +6,11 @@ Public Class Form_Debug
         Me.Location = New Point(Me.Owner.Left + Me.Owner.Width, Me.Owner.Top)
     End Sub
 
-    Private Sub Form_Debug_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
-        ' Focus goes straight back to the owner, so the game keeps input.
+    Private Sub Form_Debug_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated, MyBase.GotFocus
+        ' Focus goes straight back to the owner, so the game keeps input. Mono hands a shown
+        ' window the keys without activating it, so the owner takes the keyboard focus too.
         Me.Owner.Activate()
+        Me.Owner.Focus()
     End Sub
 
     Private Sub Form_Debug_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint

@@ -80,6 +80,8 @@ Public Class ToolsTests
         Assert.True(Menu.Visible AndAlso Debug.Visible AndAlso CommonInfo.ShortCut)
         Assert.Equal(Height + Menu.Height, Running.Height)
         Assert.Equal(New Size(340, 480), FormHarness.Screen(Running).ClientSize)
+        ' The keys stay with the game.
+        Assert.True(Eventually(Function() CBool(Running.Invoke(Function() Running.Focused)), 2))
 
         ' While playing, the debug window lists the live parameters.
         ClickOn(Running, MouseButtons.Left)
