@@ -188,16 +188,14 @@ Public Class ActionSign
             Dim RectBuf As Rectangle = Rectangle.Inflate(Item.Rect, _
                                                                                 -Item.BlinkCounter, _
                                                                                 -Item.BlinkCounter)
+            Dim PulsePen As New Pen(GetDarkColor(Item.Color, (Item.BlinkCounter * 16)))
             Select Case Item.Type
                 Case DataCapsule_Area.TypeNo.Square
-                    Grp.DrawRectangle(New Pen(GetDarkColor(Item.Color, _
-                                                                             (Item.BlinkCounter * 16))), _
-                                                    RectBuf)
+                    Grp.DrawRectangle(PulsePen, RectBuf)
                 Case DataCapsule_Area.TypeNo.Circle
-                    Grp.DrawEllipse(New Pen(GetDarkColor(Item.Color, _
-                                                                               (Item.BlinkCounter * 16))), _
-                                                    RectBuf)
+                    Grp.DrawEllipse(PulsePen, RectBuf)
             End Select
+            PulsePen.Dispose()
             SubDraw_Rect = Item
         Else
             SubDraw_Rect = Nothing
@@ -205,12 +203,14 @@ Public Class ActionSign
 
         ' The steady outline is drawn after the pulse so it stays on top, whether or not the item
         ' blinks.
+        Dim OutlinePen As New Pen(Item.Color)
         Select Case Item.Type
             Case DataCapsule_Area.TypeNo.Square
-                Grp.DrawRectangle(New Pen(Item.Color), Item.Rect)
+                Grp.DrawRectangle(OutlinePen, Item.Rect)
             Case DataCapsule_Area.TypeNo.Circle
-                Grp.DrawEllipse(New Pen(Item.Color), Item.Rect)
+                Grp.DrawEllipse(OutlinePen, Item.Rect)
         End Select
+        OutlinePen.Dispose()
     End Function
 
     Private Function SubDraw_Arrow_Straight(ByVal Grp As Graphics, _
@@ -239,6 +239,7 @@ Public Class ActionSign
             Grp.DrawLine(shadowPen, _
                          anchor + New Point(4, 4), _
                          cap + New Point(4, 4))
+            shadowPen.Dispose()
         End If
 
         Grp.DrawLine(Item.UserPen, anchor, cap)

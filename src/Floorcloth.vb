@@ -249,10 +249,13 @@ Partial Public Class Floorcloth
                         .AddLine(ScreenData.Client.Width, ScreenData.Table.Y - 8, ScreenData.Client.Width, ScreenData.Table.Y - 1)
                         .CloseFigure()
                     End With
+                    Dim PuddleBrush As New SolidBrush(Color.FromArgb(-1358888961))
                     With Grp
-                        .FillPath(New SolidBrush(Color.FromArgb(-1358888961)), Path)
+                        .FillPath(PuddleBrush, Path)
                         .DrawPath(Pens.LightBlue, Path)
                     End With
+                    PuddleBrush.Dispose()
+                    Path.Dispose()
 
                     With GrpPage(PartsNo.Working).Grp
                         .DrawImage(GrpPage(PartsNo.Floorcloth).Bmp, 0, 0)

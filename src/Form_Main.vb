@@ -1034,6 +1034,7 @@ Public Class Form_Main
             PenBrush = New Drawing2D.LinearGradientBrush(New Point(.Width \ 2, OpeningCounter - 1), New Point(.Width \ 2, OpeningCounter + 17), Color.Transparent, Color.Black)
             g.FillRectangle(PenBrush, 0, OpeningCounter, PicScreen.ClientSize.Width, OpeningCounter + 16)
             g.FillRectangle(Brushes.Black, 0, OpeningCounter + 16, PicScreen.ClientSize.Width, PicScreen.ClientSize.Height)
+            PenBrush.Dispose()
         End With
 
 
@@ -1135,6 +1136,7 @@ Public Class Form_Main
             Next
             .ResetTransform()
             .DrawLine(Pens.LightGray, 19, 220, 322, 220)
+            gp.Dispose()
 
         End With
 

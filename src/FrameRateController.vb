@@ -12,9 +12,9 @@ Public Class FrameRateController
     'フレームレート計測用
     '---------------------
     Private Structure FrameRateData
-        Dim Rate As Byte            'フレームレート監視用変数
+        Dim Rate As Integer         'フレームレート監視用変数
         Dim BaseTime As Integer     '１秒を計測する時にWindowsが起動してから何ミリ秒たっているかを記録
-        Dim Counter As Byte         'フレーム数をカウントする変数
+        Dim Counter As Integer      'フレーム数をカウントする変数
     End Structure
     Private pFpsStatus As FrameRateData
 
@@ -47,9 +47,9 @@ Public Class FrameRateController
         tNow = Environment.TickCount 'tNowにWindows起動時から現在までの経過時間（ミリ秒）をいれる。
         pFpsStatus.Counter += 1
 
-        ' Counter and Rate are Byte, so one window can count at most 255 frames. Rate stays 0
-        ' until the first window of more than 999 ms has closed.
-        If tNow - pFpsStatus.BaseTime > 999 Then
+        ' Rate stays 0 until the first window of more than 999 ms has closed. The difference is
+        ' taken in 32 bits, so it stays right when the tick count wraps after about 24.9 days.
+        If ((CLng(tNow) - pFpsStatus.BaseTime) And UInteger.MaxValue) > 999 Then
             pFpsStatus.Rate = pFpsStatus.Counter
             pFpsStatus.Counter = 0
             pFpsStatus.BaseTime = tNow
@@ -74,13 +74,13 @@ Public Class FrameRateController
         tNow = Environment.TickCount
 
         '差を計算
-        tDiff = tNow - pWaitStatus.BaseTime
+        tDiff = CInt((CLng(tNow) - pWaitStatus.BaseTime) And UInteger.MaxValue)
 
         Do While tDiff < pWaitStatus.Wait
             'tNowにWindows起動時から現在までの経過時間をいれる。
             tNow = Environment.TickCount
             '差を計算
-            tDiff = tNow - pWaitStatus.BaseTime
+            tDiff = CInt((CLng(tNow) - pWaitStatus.BaseTime) And UInteger.MaxValue)
 
             ' Sleeps in 10 ms steps only while more than 9 ms remain, then spins with message
             ' pumping only, so the wait ends closer to the target.
@@ -92,7 +92,7 @@ Public Class FrameRateController
             End If
         Loop
 
-        pWaitStatus.QualityTime = tNow - pWaitStatus.BaseTime
+        pWaitStatus.QualityTime = CInt((CLng(tNow) - pWaitStatus.BaseTime) And UInteger.MaxValue)
 
         '要求時間と比べ良い調整を図る
         pWaitStatus.Difference = pWaitStatus.ClaimTime - pWaitStatus.QualityTime
@@ -122,7 +122,7 @@ Public Class FrameRateController
 
     'フレームレート・計測時間の差
     Structure StatusOutPut
-        Public FrameRate As Byte
+        Public FrameRate As Integer
         Public QualityTime As Integer
     End Structure
     ReadOnly Property Status() As StatusOutPut

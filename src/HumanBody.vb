@@ -523,24 +523,33 @@ Partial Public Class HumanBody
                 Dim R As Byte
                 Dim C As Color
 
+                Dim GaugePen As Pen
                 R = CByte(41 + MouthSubSystem.GetNoodlePersentage)
                 C = Color.LightGreen
-                Grp.DrawEllipse(New Pen(Color.FromArgb(160, C), 3), New Rectangle(Position - New Point(R, R), New Size(R * 2, R * 2)))
-
-                Grp.DrawEllipse(New Pen(C), New Rectangle(Position - New Point(R, R), New Size(R * 2, R * 2)))
+                GaugePen = New Pen(Color.FromArgb(160, C), 3)
+                Grp.DrawEllipse(GaugePen, New Rectangle(Position - New Point(R, R), New Size(R * 2, R * 2)))
+                GaugePen.Dispose()
+                GaugePen = New Pen(C)
+                Grp.DrawEllipse(GaugePen, New Rectangle(Position - New Point(R, R), New Size(R * 2, R * 2)))
+                GaugePen.Dispose()
 
                 R = CByte(41 + LungSubSystem.GetAirPercentage)
                 C = Color.LightBlue
-                Grp.DrawEllipse(New Pen(Color.FromArgb(160, C), 3), New Rectangle(Position - New Point(R, R), New Size(R * 2, R * 2)))
-
-                Grp.DrawEllipse(New Pen(C), New Rectangle(Position - New Point(R, R), New Size(R * 2, R * 2)))
+                GaugePen = New Pen(Color.FromArgb(160, C), 3)
+                Grp.DrawEllipse(GaugePen, New Rectangle(Position - New Point(R, R), New Size(R * 2, R * 2)))
+                GaugePen.Dispose()
+                GaugePen = New Pen(C)
+                Grp.DrawEllipse(GaugePen, New Rectangle(Position - New Point(R, R), New Size(R * 2, R * 2)))
+                GaugePen.Dispose()
 
                 ' GetPositin advances the animation on every Draw call, and its coordinates are
                 ' fixed rather than offset by Position.
                 If AtitiFlag Then Grp.DrawImage(GrpPage(PageIndex.Tongue).Bmp, Tongue.GetPositin)
 
                 If AppearCounter < &HFFUI Then
-                    Grp.FillRectangle(New SolidBrush(Color.FromArgb(AppearCounter, Color.Black)), New Rectangle(Position - CType(GrpPage(PageIndex.Lip).Center, Size), GrpPage(PageIndex.Lip).Bmp.Size))
+                    Dim FadeBrush As New SolidBrush(Color.FromArgb(AppearCounter, Color.Black))
+                    Grp.FillRectangle(FadeBrush, New Rectangle(Position - CType(GrpPage(PageIndex.Lip).Center, Size), GrpPage(PageIndex.Lip).Bmp.Size))
+                    FadeBrush.Dispose()
                 End If
             Case StatusNo.Preview
                 Grp.DrawImage(GrpPage(PageIndex.Lip).Bmp, Position)
@@ -568,6 +577,9 @@ Partial Public Class HumanBody
             lgb = New Drawing2D.LinearGradientBrush(New Point(170, 121), New Point(170, 171), Color.Black, Color.FromArgb(0))
 
             Grp.FillRegion(lgb, RRegion)
+            lgb.Dispose()
+            RRegion.Dispose()
+            Gpath.Dispose()
         End If
     End Sub
 

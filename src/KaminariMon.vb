@@ -142,6 +142,8 @@ Public Class KaminariMon
 
             End With
 
+            .Grp.Dispose()
+            .Bmp.Dispose()
         End With
 
     End Sub

@@ -220,9 +220,12 @@ Another_Rnd:    m = Int(Rnd() * Me.Elements.Length)
                 Clip = CType(Clipboard.GetImage, Bitmap)
             End If
             gra.DrawImage(Clip, n * 15, 0)
+            Clip.Dispose()
         Next
 
         Clipboard.SetImage(ClipBox)
+        gra.Dispose()
+        ClipBox.Dispose()
     End Sub
 
 End Class

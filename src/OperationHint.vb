@@ -168,7 +168,10 @@ Public Class OperationHint
             Dim InverseLPush As Image = CType(GrpPage(PageIndex.LPush).Bmp.Clone, Image) '左押し模様を複製
             InverseLPush.RotateFlip(RotateFlipType.RotateNoneFlipX)
             '   左右反転
+            .Grp.Dispose()
+            .Bmp.Dispose()
             .Bmp = CType(InverseLPush.Clone, Bitmap)
+            .Grp = Graphics.FromImage(.Bmp)
             InverseLPush.Dispose()
         End With 'GrpPage(WorkIndex)
 #End Region

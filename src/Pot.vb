@@ -679,14 +679,17 @@ Public Class Pot
         WorkPOS = Me._Position + New Size(&H5E, &HCE)
         ' The meter bottom is fixed at (94, 206), and its height equals the gauge, up to 128 px.
         TopPOS = WorkPOS - New Size(&H20, HotWater.Gauge)
-        Grp.FillRectangle(New SolidBrush(Color.FromArgb(&H8000FFFF)), New Rectangle(TopPOS, New Size(WorkPOS - New Size(TopPOS))))
+        Dim MeterBrush As New SolidBrush(Color.FromArgb(&H8000FFFF))
+        Grp.FillRectangle(MeterBrush, New Rectangle(TopPOS, New Size(WorkPOS - New Size(TopPOS))))
         '-----
         '火力メーター
         '-----
         RANGE = &H41 - PotData.PressureGauge
         WorkA = PotData.PressureGauge * &H3
-        Grp.FillRectangle(New SolidBrush(Color.FromArgb(WorkA, Color.Red)), New Rectangle(Me._Position + _
+        MeterBrush.Color = Color.FromArgb(WorkA, Color.Red)
+        Grp.FillRectangle(MeterBrush, New Rectangle(Me._Position + _
                                 New Size(&H64, &HCE - RANGE), New Size(&H20, RANGE)))
+        MeterBrush.Dispose()
         '-----
         '出湯状況の描
         '-----

@@ -402,7 +402,9 @@ Partial Public Class Timer_3min
                     .AddArc(C2R(_Position + TimerData.Center, 68, 0.75), 180, 180)
                     .AddArc(C2R(_Position + TimerData.Center, 68), 0, 180)
                 End With
-                Grp.FillPath(New SolidBrush(Color.FromArgb(&HDF080808)), Path)
+                Dim BeltBrush As New SolidBrush(Color.FromArgb(&HDF080808))
+                Grp.FillPath(BeltBrush, Path)
+                BeltBrush.Dispose()
                 Path.Dispose()
                 Select Case PendulumData.Status
                     Case PendulumParameter.StatusNo.Rakka
@@ -457,13 +459,17 @@ Partial Public Class Timer_3min
                 p(3) = p(0) + New Point(Roll(AddTime).X * 16, Roll(AddTime).Y * 16)
                 Grp.FillPolygon(Brushes.Red, p)
                 Grp.DrawPolygon(Pens.DarkRed, p)
-                Grp.DrawLine(New Pen(Color.FromArgb(&HFFFF4040)), p(0), p(2))
+                Dim HandPen As New Pen(Color.FromArgb(&HFFFF4040))
+                Grp.DrawLine(HandPen, p(0), p(2))
+                HandPen.Dispose()
                 Dim m As Integer '分
                 ' One turn of the blue hand is 720 counts, one minute.
                 m = TimerData.Counter Mod Time1Roll
                 p(1) = p(0) + New Point(Roll(m).X * 32, Roll(m).Y * 32)
                 p(2) = p(0) + New Point(Roll(m).X * 36, Roll(m).Y * 36)
-                Grp.DrawLine(New Pen(Color.Blue, 3), p(0), p(1))
+                HandPen = New Pen(Color.Blue, 3)
+                Grp.DrawLine(HandPen, p(0), p(1))
+                HandPen.Dispose()
                 Grp.DrawLine(Pens.LightBlue, p(0), p(2))
                 Grp.DrawImage(GrpPage(PageIndex.Timer).Bmp, _Position)
                 Dim z As Integer 'ゼロ時間
@@ -488,8 +494,11 @@ Partial Public Class Timer_3min
                 End If
                 Dim PtTime As Point = _Position + TimerData.Center + New Size(1, 2)
                 ' At the end z - 1 is -1, drawn with alpha 0.
-                Grp.DrawString(CStr(z - 1), TimerData.Font, New SolidBrush(Color.FromArgb(Prev_Force, TimerData.Color)), PtTime.X, PtTime.Y, TimerData.Format)
-                Grp.DrawString(CStr(z), TimerData.Font, New SolidBrush(Color.FromArgb(Zero_Force, TimerData.Color)), PtTime.X, PtTime.Y, TimerData.Format)
+                Dim DigitBrush As New SolidBrush(Color.FromArgb(Prev_Force, TimerData.Color))
+                Grp.DrawString(CStr(z - 1), TimerData.Font, DigitBrush, PtTime.X, PtTime.Y, TimerData.Format)
+                DigitBrush.Color = Color.FromArgb(Zero_Force, TimerData.Color)
+                Grp.DrawString(CStr(z), TimerData.Font, DigitBrush, PtTime.X, PtTime.Y, TimerData.Format)
+                DigitBrush.Dispose()
             ' Lays every page out side by side: ring right of the clock, rail below it, gears
             ' right of the rail.
             Case StatusNo.Preview

@@ -113,4 +113,25 @@ Public Class ScreensTests
             IO.File.Delete(path)
         End Try
     End Sub
+
+    <Fact>
+    Public Sub AScreenPackIsDeletedByItsNameInAnyCase()
+        Dim f As Form_Main = FormHarness.LoadedForm()
+        Dim Engine As PML_Engine.Core = FormHarness.GetField(f, "myPmlGame")
+        Engine.Delete("opening")
+        Assert.Null(Engine("OPENING"))
+        f.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub FrameCounterReportsARateAbove255()
+        Dim Counter As New FrameRateController
+        Counter.FrameRate_initialize()
+        For Frame As Integer = 1 To 300
+            Counter.FrameRate_Counter()
+        Next
+        Thread.Sleep(1000)
+        Counter.FrameRate_Counter()
+        Assert.Equal(301, CInt(Counter.Status.FrameRate))
+    End Sub
 End Class

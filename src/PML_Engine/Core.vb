@@ -41,7 +41,7 @@ Public Class Core
     End Sub
     Public Sub Delete(ByVal Key As String)
         Dim TempKey As String = UCase(Key)
-        RemoveHandler CType(_PackList(Key), Pack).Changed, AddressOf Changed
+        RemoveHandler CType(_PackList(TempKey), Pack).Changed, AddressOf Changed
         _OrderList.Remove(TempKey)
         _PackList.Remove(TempKey)
     End Sub
@@ -230,9 +230,10 @@ Public Class Core
 
                     ElseIf ReciteWord <> "" Then
                         With DrawPoint
-                            _Target.DrawString(ReciteWord, TempFont, _
-                            New LinearGradientBrush(DrawPoint, New Point(DrawPoint.X + DrawStringSize.Width, DrawPoint.Y _
-                            + DrawStringSize.Height), GradientPoint(0), GradientPoint(1)), DrawPoint)
+                            Dim GradientBrush As New LinearGradientBrush(DrawPoint, New Point(DrawPoint.X + DrawStringSize.Width, DrawPoint.Y _
+                            + DrawStringSize.Height), GradientPoint(0), GradientPoint(1))
+                            _Target.DrawString(ReciteWord, TempFont, GradientBrush, DrawPoint)
+                            GradientBrush.Dispose()
 
                         End With
                     End If
@@ -292,10 +293,11 @@ Public Class Core
                             SubDataSet = New String() {""}
                             Parameter_Decoder(SubCommandData(1), SubDataSet)
                             Dim Color1 As Integer = TextBrush.Color.ToArgb
-                            ' The trailing "&" makes Val read a hex literal as a Long. The top
-                            ' byte of the value is alpha, so 16711680 (no alpha byte) draws fully
+                            ' The trailing "&" makes Val read a hex literal as a Long, and its low
+                            ' 32 bits are taken as the signed ARGB value, so &HFFFF0000 is opaque
+                            ' red. The top byte is alpha, so 16711680 (no alpha byte) draws fully
                             ' transparent.
-                            If SubDataSet(0) <> "" Then Color1 = CInt(Val(SubDataSet(0) & "&"))
+                            If SubDataSet(0) <> "" Then Color1 = CInt(CLng(Val(SubDataSet(0) & "&")) << 32 >> 32)
                             TextBrush.Color = Color.FromArgb(Color1)
 
                         Case "RGB", "3"
@@ -367,6 +369,7 @@ Public Class Core
                         Next
                     End If
 
+                    TempFont.Dispose()
                     TempFont = New Font(FontName, FontSize, FontStyle)
 
                 Case "ANTIALIAS", "AA"
@@ -483,6 +486,8 @@ Public Class Core
         Z = _Target.MeasureCharacterRanges(St, F, rect, strFmt)
         StringSize = New SizeF(Z(0).GetBounds(_Target).Width, Z(0).GetBounds(_Target).Height)
         StringSize.Width = StringSize.Width - ZeroSize.Width
+        strFmt.Dispose()
+        Z(0).Dispose()
 
         Return StringSize
     End Function
