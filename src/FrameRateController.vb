@@ -47,9 +47,8 @@ Public Class FrameRateController
         tNow = Environment.TickCount 'tNowにWindows起動時から現在までの経過時間（ミリ秒）をいれる。
         pFpsStatus.Counter += 1
 
-        ' Rate stays 0 until the first window of more than 999 ms has closed. The difference is
-        ' taken in 32 bits, so it stays right when the tick count wraps after about 24.9 days.
-        If ((CLng(tNow) - pFpsStatus.BaseTime) And UInteger.MaxValue) > 999 Then
+        ' Rate stays 0 until the first window of more than 999 ms has closed.
+        If Elapsed(tNow, pFpsStatus.BaseTime) > 999 Then
             pFpsStatus.Rate = pFpsStatus.Counter
             pFpsStatus.Counter = 0
             pFpsStatus.BaseTime = tNow
@@ -74,13 +73,13 @@ Public Class FrameRateController
         tNow = Environment.TickCount
 
         '差を計算
-        tDiff = CInt((CLng(tNow) - pWaitStatus.BaseTime) And UInteger.MaxValue)
+        tDiff = Elapsed(tNow, pWaitStatus.BaseTime)
 
         Do While tDiff < pWaitStatus.Wait
             'tNowにWindows起動時から現在までの経過時間をいれる。
             tNow = Environment.TickCount
             '差を計算
-            tDiff = CInt((CLng(tNow) - pWaitStatus.BaseTime) And UInteger.MaxValue)
+            tDiff = Elapsed(tNow, pWaitStatus.BaseTime)
 
             ' Sleeps in 10 ms steps only while more than 9 ms remain, then spins with message
             ' pumping only, so the wait ends closer to the target.
@@ -92,7 +91,7 @@ Public Class FrameRateController
             End If
         Loop
 
-        pWaitStatus.QualityTime = CInt((CLng(tNow) - pWaitStatus.BaseTime) And UInteger.MaxValue)
+        pWaitStatus.QualityTime = Elapsed(tNow, pWaitStatus.BaseTime)
 
         '要求時間と比べ良い調整を図る
         pWaitStatus.Difference = pWaitStatus.ClaimTime - pWaitStatus.QualityTime
@@ -115,6 +114,14 @@ Public Class FrameRateController
         Application.DoEvents()
         If Time > 0 Then System.Threading.Thread.Sleep(Time)
     End Sub
+
+    ''' <summary>
+    ''' Milliseconds from BaseTime to tNow, taken in 32 bits so the difference stays right when the
+    ''' tick count wraps after about 24.9 days.
+    ''' </summary>
+    Private Shared Function Elapsed(ByVal tNow As Integer, ByVal BaseTime As Integer) As Integer
+        Return CInt((CLng(tNow) - BaseTime) And UInteger.MaxValue)
+    End Function
 
 #End Region
 
