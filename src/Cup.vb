@@ -475,9 +475,9 @@ Public Class Cup
 
                 ' The hover lock is taken when it isn't held yet, or when the cursor has gone back
                 ' to default.
-                If ((Not CommonInfo.MouseData.GetLocckersName(Mouse.PositionKey.Cup)) OrElse (CommonInfo.MouseData.Cursor = Cursors.Default)) AndAlso flgGrabbable Then
+                If ((Not CommonInfo.MouseData.GetLockersName(Mouse.PositionKey.Cup)) OrElse (CommonInfo.MouseData.Cursor = Cursors.Default)) AndAlso flgGrabbable Then
                     With CommonInfo.MouseData
-                        If Not .GetLocckersName(Mouse.PositionKey.Cup) Then .Locked(Mouse.PositionKey.Cup)
+                        If Not .GetLockersName(Mouse.PositionKey.Cup) Then .Locked(Mouse.PositionKey.Cup)
                         .Cursor = Cursors.Hand
                     End With
 
@@ -486,7 +486,7 @@ Public Class Cup
                         .ActionShow.Enqueue(OperationHint.ActionBit.Cup)
                         .Enabled = True
                     End With
-                ElseIf CommonInfo.MouseData.GetLocckersName(Mouse.PositionKey.Cup) AndAlso (Not flgGrabbable) Then
+                ElseIf CommonInfo.MouseData.GetLockersName(Mouse.PositionKey.Cup) AndAlso (Not flgGrabbable) Then
                     With CommonInfo.MouseData
                         .Locked(Mouse.PositionKey.Cup)
                         .Cursor = Cursors.Default

@@ -50,7 +50,7 @@ Public Class Form_Main
     Private BestTime As TimeSpan
 
     ''' <summary>新記録達成時 True</summary>
-    Private NewRecode As Boolean
+    Private NewRecord As Boolean
 
     ''' <summary>開始時スクロールカウンタ</summary>
     Private OpeningCounter As Integer
@@ -796,7 +796,7 @@ Public Class Form_Main
                     .Text(4) = IIf(PlayTime < BestTime, "NEW RECORD", "")
                     If PlayTime < BestTime Then
                         BestTime = PlayTime
-                        NewRecode = True
+                        NewRecord = True
                     End If
                     .Text(3) = BestTime.ToString("hh\:mm\:ss\.fff")
                 End With
@@ -948,25 +948,25 @@ Public Class Form_Main
             Dim Y As Integer = ScreenData.Table.Y
 
             '上部バー
-            Dim PenBrash As New Drawing2D.LinearGradientBrush(New Point(X, Y), New Point(BackPage.Bmp.Width, BackPage.Bmp.Height), Color.FromArgb(&HFFFFD178), Color.FromArgb(&HFFBA7422))
+            Dim PenBrush As New Drawing2D.LinearGradientBrush(New Point(X, Y), New Point(BackPage.Bmp.Width, BackPage.Bmp.Height), Color.FromArgb(&HFFFFD178), Color.FromArgb(&HFFBA7422))
             ' The bars start at the table origin. There is a 24 px top bar, a 16 px bar below it
             ' shifted 16 px right, and a 32 px wide bar from X + 32 down to the bottom. Widths
             ' that run past the right edge are clipped.
-            .FillRectangle(PenBrash, X, Y, BackPage.Bmp.Width - X, 24)
+            .FillRectangle(PenBrush, X, Y, BackPage.Bmp.Width - X, 24)
 
             'カーブbar
-            .FillRectangle(PenBrash, X + 16, Y + 24, BackPage.Bmp.Width - X, 16)
+            .FillRectangle(PenBrush, X + 16, Y + 24, BackPage.Bmp.Width - X, 16)
 
             '縦Bar
-            .FillRectangle(PenBrash, X + 16 + 16, Y + 24 + 16, 32, BackPage.Bmp.Height - (Y + 24 + 16))
+            .FillRectangle(PenBrush, X + 16 + 16, Y + 24 + 16, 32, BackPage.Bmp.Height - (Y + 24 + 16))
 
             '上部　影
-            PenBrash = New Drawing2D.LinearGradientBrush(New Point(BackPage.Bmp.Width, Y + 24), New Point(X + 16, Y + 24), Color.FromArgb(&H20000000), Color.FromArgb(&H10000000))
-            .FillRectangle(PenBrash, X + 16, Y + 24, BackPage.Bmp.Width - X, 16)
+            PenBrush = New Drawing2D.LinearGradientBrush(New Point(BackPage.Bmp.Width, Y + 24), New Point(X + 16, Y + 24), Color.FromArgb(&H20000000), Color.FromArgb(&H10000000))
+            .FillRectangle(PenBrush, X + 16, Y + 24, BackPage.Bmp.Width - X, 16)
 
             '縦bar 右影
-            PenBrash = New Drawing2D.LinearGradientBrush(New Point(X + 16 + 16 + 32, Y + 24 + 16), New Point(X + 16 + 16, BackPage.Bmp.Height), Color.FromArgb(&H70000000), Color.FromArgb(&H0))
-            .FillRectangle(PenBrash, X + 16 + 16, Y + 24 + 16, 32, BackPage.Bmp.Height - (Y + 24 + 16))
+            PenBrush = New Drawing2D.LinearGradientBrush(New Point(X + 16 + 16 + 32, Y + 24 + 16), New Point(X + 16 + 16, BackPage.Bmp.Height), Color.FromArgb(&H70000000), Color.FromArgb(&H0))
+            .FillRectangle(PenBrush, X + 16 + 16, Y + 24 + 16, 32, BackPage.Bmp.Height - (Y + 24 + 16))
 
             '仮仕様---------------------------------------------------------
         End With
@@ -1292,7 +1292,7 @@ Public Class Form_Main
                                        " [" & LSet(Format(.LeftButton(Mouse.ButtomKey.Master), "On/Off"), 3) & "|" & _
                                               RSet(.Delta(False).ToString, 4) & "|" & _
                                               LSet(Format(.RightButton(Mouse.ButtomKey.Master), "On/Off"), 3) & "]" & _
-                                       ControlChars.NewLine & "      施錠者 = " & .GetLocckersName & _
+                                       ControlChars.NewLine & "      施錠者 = " & .GetLockersName & _
                                        ControlChars.NewLine & ControlChars.NewLine
 
         End With
@@ -1440,7 +1440,7 @@ Public Class Form_Main
     ''' <remarks></remarks>
     Private Sub FileWriter()
         'セーブ
-        If NewRecode Then
+        If NewRecord Then
             '保存先
             Dim FName As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "Save.dat")
 

@@ -45,13 +45,13 @@ Public Class KaminariMon
     End Structure
 
     Private Structure DataPack
-        Public BaseDate As DataCapsule
+        Public BaseData As DataCapsule
         Public Angle As Integer
         Public CopyScale As Single
         Public Sub New(ByVal Data As DataCapsule)
-            Me.BaseDate = Data
+            Me.BaseData = Data
             Me.Angle = 0
-            Me.CopyScale = BaseDate.Minimum
+            Me.CopyScale = BaseData.Minimum
         End Sub
     End Structure
 
@@ -199,19 +199,19 @@ Public Class KaminariMon
 
                     ' Adding 360 keeps the result non-negative for RollSpeed down to -360. For
                     ' example, 10 - 30 + 360 gives 340.
-                    tmp.Angle = (tmp.Angle + tmp.BaseDate.RollSpeed + 360) Mod 360
-                    tmp.CopyScale += tmp.BaseDate.ChangeSpeed
+                    tmp.Angle = (tmp.Angle + tmp.BaseData.RollSpeed + 360) Mod 360
+                    tmp.CopyScale += tmp.BaseData.ChangeSpeed
                     ' A zero or negative ChangeSpeed takes the shrinking branch at once. CopyScale
                     ' starts at Minimum, so such an item is removed on its first Draw unless
                     ' LoopFlag is set.
-                    If (tmp.BaseDate.ChangeSpeed > 0) Then
-                        If (tmp.CopyScale >= tmp.BaseDate.Maximum) Then
-                            tmp.BaseDate.ChangeSpeed *= -1
+                    If (tmp.BaseData.ChangeSpeed > 0) Then
+                        If (tmp.CopyScale >= tmp.BaseData.Maximum) Then
+                            tmp.BaseData.ChangeSpeed *= -1
                         End If
                     Else
-                        If (tmp.CopyScale <= tmp.BaseDate.Minimum) Then
-                            If (tmp.BaseDate.LoopFlag) Then
-                                tmp.BaseDate.ChangeSpeed *= -1
+                        If (tmp.CopyScale <= tmp.BaseData.Minimum) Then
+                            If (tmp.BaseData.LoopFlag) Then
+                                tmp.BaseData.ChangeSpeed *= -1
                             Else
                                 Canceled = True
                             End If
@@ -227,10 +227,10 @@ Public Class KaminariMon
                         ' stays listed.
                         If (tmp.CopyScale >= 0.001) Then
                             With Grp
-                                .TranslateTransform(tmp.BaseDate.Position.X, tmp.BaseDate.Position.Y)
+                                .TranslateTransform(tmp.BaseData.Position.X, tmp.BaseData.Position.Y)
                                 .RotateTransform(tmp.Angle)
                                 .ScaleTransform(tmp.CopyScale, tmp.CopyScale)
-                                .DrawImage(GrpPage(tmp.BaseDate.Type).Bmp, New Point(-GrpPage(tmp.BaseDate.Type).Center.X, -GrpPage(tmp.BaseDate.Type).Center.Y))
+                                .DrawImage(GrpPage(tmp.BaseData.Type).Bmp, New Point(-GrpPage(tmp.BaseData.Type).Center.X, -GrpPage(tmp.BaseData.Type).Center.Y))
                                 ' This also discards any transform the caller had set on Grp.
                                 .ResetTransform()
                             End With

@@ -156,15 +156,15 @@ Public Class Mouse
         End If
     End Function
 
-    Public Function GetLocckersName(ByVal name As PositionKey) As Boolean
+    Public Function GetLockersName(ByVal name As PositionKey) As Boolean
         Return (Me.PositionLocker = name)
     End Function
 
-    Public Function GetLocckersName(ByVal name As ButtomKey) As Boolean
+    Public Function GetLockersName(ByVal name As ButtomKey) As Boolean
         Return (Me.ButtonLocker = name)
     End Function
 
-    Public Function GetLocckersName() As String
+    Public Function GetLockersName() As String
         ' LSet pads or cuts each name to 8 characters for a fixed-width readout.
         Return "Pos:" & LSet(Me.PositionLocker.ToString, 8) & " / But:" & LSet(Me.ButtonLocker.ToString, 8)
     End Function

@@ -239,10 +239,10 @@ Partial Public Class Naruto
 
     End Sub
 
-    Public Sub Judged(ByVal Anser As Boolean)
+    Public Sub Judged(ByVal Answer As Boolean)
         ' True removes the piece. False sends it falling back to StopPoint, after which Behaving
         ' returns it to Show.
-        _Status = CType(IIf(Anser, StatusNo.Nothing, StatusNo.Otiru), StatusNo)
+        _Status = CType(IIf(Answer, StatusNo.Nothing, StatusNo.Otiru), StatusNo)
     End Sub
 
 

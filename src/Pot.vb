@@ -319,7 +319,7 @@ Public Class Pot
                             '水増やし時
                             HotWater.SeesawButton.Clear()
                             With MouseData
-                                If .GetLocckersName(Mouse.PositionKey.Pot) Then
+                                If .GetLockersName(Mouse.PositionKey.Pot) Then
                                 Else
                                     .Locked(Mouse.PositionKey.Pot)
                                     .Cursor = Cursors.Hand
@@ -341,7 +341,7 @@ Public Class Pot
                             '火力調節時
                             MouseData.Delta(True) = 0
                             With MouseData
-                                If .GetLocckersName(Mouse.PositionKey.Pot) Then
+                                If .GetLockersName(Mouse.PositionKey.Pot) Then
                                 Else
                                     .Locked(Mouse.PositionKey.Pot)
                                     .Cursor = Cursors.Hand
@@ -363,7 +363,7 @@ Public Class Pot
                                 '出湯中
                             Else
                                 With MouseData
-                                    If .GetLocckersName(Mouse.PositionKey.Pot) Then
+                                    If .GetLockersName(Mouse.PositionKey.Pot) Then
                                     Else
                                         .Locked(Mouse.PositionKey.Pot)
                                         .Cursor = Cursors.Hand
@@ -395,7 +395,7 @@ Public Class Pot
                             'スイッチ
                             If CommonInfo.ShortCut Then
                                 With CommonInfo.MouseData
-                                    If .GetLocckersName(Mouse.PositionKey.Pot) Then
+                                    If .GetLockersName(Mouse.PositionKey.Pot) Then
                                     Else
                                         .Locked(Mouse.PositionKey.Pot)
                                     End If
@@ -421,7 +421,7 @@ Public Class Pot
 
                         Case AreaNo.Free
                             '無関係
-                                If MouseData.GetLocckersName(Mouse.PositionKey.Pot) Then
+                                If MouseData.GetLockersName(Mouse.PositionKey.Pot) Then
                                     MouseData.Locked(Mouse.PositionKey.Pot)
                                     MouseData.Cursor = Cursors.Default
                                     OpHint.Enabled = False

@@ -176,7 +176,7 @@ Partial Public Class Timer_3min
                         ElseIf AreaJudge(_Position + TimerData.Center - New Point(0, 57), 13, CommonInfo.MouseData(Mouse.PositionKey.Timer)) = True Then
                             If CommonInfo.ShortCut = True Then
                                 With CommonInfo.MouseData
-                                    If .GetLocckersName(Mouse.PositionKey.Pot) = False Then
+                                    If .GetLockersName(Mouse.PositionKey.Pot) = False Then
                                         .Locked(Mouse.PositionKey.Pot)
                                     End If
                                     .Cursor = Cursors.Hand
@@ -202,7 +202,7 @@ Partial Public Class Timer_3min
                                     End If
                                 End If
                             End If
-                        ElseIf CommonInfo.MouseData.GetLocckersName(Mouse.PositionKey.Timer) = True Then
+                        ElseIf CommonInfo.MouseData.GetLockersName(Mouse.PositionKey.Timer) = True Then
                             Area = AreaNo.Free
                             CommonInfo.MouseData.Locked(Mouse.PositionKey.Timer)
                             CommonInfo.MouseData.Cursor = Cursors.Default

@@ -451,12 +451,12 @@ Public Class Core
     ''' "5" with three slots becomes "5,," and gives {"5","",""}. Extra values past the slot count
     ''' are ignored, and every value is uppercased and trimmed.
     ''' </summary>
-    Private Sub Parameter_Decoder(ByVal Source As String, ByRef Resuit() As String)
-        Dim ParameterCount As Byte = CByte(Resuit.Length)
+    Private Sub Parameter_Decoder(ByVal Source As String, ByRef Result() As String)
+        Dim ParameterCount As Byte = CByte(Result.Length)
         Dim Temp As Byte
         Dim ParameterData() As String = Split(Source & StrDup(ParameterCount - 1, ","), ",")
         For Temp = 0 To ParameterCount - 1
-            Resuit(Temp) = UCase(ParameterData(Temp)).Trim
+            Result(Temp) = UCase(ParameterData(Temp)).Trim
         Next
     End Sub
 
