@@ -6,7 +6,7 @@ Partial Public Class HumanBody
         Public Sub New(ByVal FrontValue As Integer, ByVal RearValue As Integer)
             _Front = FrontValue
             _Rear = RearValue
-            NoodlePersentage()
+            NoodlePercentage()
         End Sub
 
         Private _Front As Integer
@@ -16,7 +16,7 @@ Partial Public Class HumanBody
             End Get
             Set(ByVal value As Integer)
                 _Front = value
-                NoodlePersentage()
+                NoodlePercentage()
             End Set
         End Property
         Private _Rear As Integer
@@ -26,17 +26,17 @@ Partial Public Class HumanBody
             End Get
             Set(ByVal value As Integer)
                 _Rear = value
-                NoodlePersentage()
+                NoodlePercentage()
             End Set
         End Property
 
         Private _NoodlePercentage As Byte
-        Public ReadOnly Property GetNoodlePersentage() As Byte
+        Public ReadOnly Property GetNoodlePercentage() As Byte
             Get
                 Return _NoodlePercentage
             End Get
         End Property
-        Private Sub NoodlePersentage()
+        Private Sub NoodlePercentage()
             ' Gauge rings are drawn at 41 plus this value, so 0..65 gives radii 41..106, the span
             ' HoverJudge treats as Gauge. For example, a total of 1024 gives 32.5, which CByte
             ' rounds to even, 32. Totals above about 7878 or below 0 overflow CByte, and Front and
@@ -63,11 +63,11 @@ Partial Public Class HumanBody
         End Enum
 
         Private NowPos As Pos
-        Private BeforPos As Pos
+        Private BeforePos As Pos
 
         Public BreathStatus As BreathStatusNo
         Public Sub SetNowPos(ByVal Position As Point, Optional ByVal InitFlag As Boolean = False)
-            If Not InitFlag Then BeforPos = NowPos
+            If Not InitFlag Then BeforePos = NowPos
             NowPos.SetPos = Position
             ' The angle ends up in [0, 2π), measured from +X toward +Y, which points down on
             ' screen. Atan only covers (-π/2, π/2), hence the two shifts by π. The centre point
@@ -86,20 +86,20 @@ Partial Public Class HumanBody
             NowPos.Range = CInt(Math.Sqrt(NowPos.X ^ 2 + NowPos.Y ^ 2))
             ' With InitFlag both positions are equal, so the next GetPower returns 0 rather than a
             ' jump from a stale position.
-            If InitFlag Then BeforPos = NowPos
+            If InitFlag Then BeforePos = NowPos
         End Sub
         Public Function GetPower() As Integer
-            Dim RotFlag As Integer = Math.Sign(NowPos.Angle - BeforPos.Angle)
+            Dim RotFlag As Integer = Math.Sign(NowPos.Angle - BeforePos.Angle)
             ' A step of π or more means the mouse crossed the seam where the angle wraps from 2π
             ' to 0, so the sign is flipped. For example, going from 6.0 to 0.2 rad counts as a
             ' forward turn.
-            If Math.Abs(NowPos.Angle - BeforPos.Angle) >= Math.PI Then
+            If Math.Abs(NowPos.Angle - BeforePos.Angle) >= Math.PI Then
                 RotFlag = -RotFlag
             End If
             ' This is the length of the mouse step, signed by the turning direction. Moving from
             ' (30,0) to (0,30) gives +42 and the reverse gives -42. Purely radial movement gives 0
             ' because the angle does not change.
-            Dim Power As Integer = CInt(Math.Sqrt((NowPos.X - BeforPos.X) ^ 2 + (NowPos.Y - BeforPos.Y) ^ 2) * RotFlag)
+            Dim Power As Integer = CInt(Math.Sqrt((NowPos.X - BeforePos.X) ^ 2 + (NowPos.Y - BeforePos.Y) ^ 2) * RotFlag)
             Return CInt(Power)
         End Function
 
@@ -149,7 +149,7 @@ Partial Public Class HumanBody
             End Set
         End Property
 
-        Function GetPositin(Optional ByVal NextFlag As Boolean = True) As Point
+        Function GetPosition(Optional ByVal NextFlag As Boolean = True) As Point
             Dim P As Point
             ' CInt(True) is -1 in VB, so counters 0, 1, 2, 3 map to offsets 0, 1, 2, 1 and X to
             ' 131, 139, 147, 139, making the tongue swing back and forth instead of jumping back.
@@ -330,7 +330,7 @@ Partial Public Class HumanBody
     Sub Behaving()
         ' Static keeps the last hovered area between ticks, so hints are replaced only when the
         ' area changes.
-        Static Sleepy As AreaNo = AreaNo.Other
+        Static LastArea As AreaNo = AreaNo.Other
         If Status = StatusNo.Susuru Then
             _Force = 0
             Dim Power As Integer = 0
@@ -342,10 +342,10 @@ Partial Public Class HumanBody
                 Case AreaNo.Gauge
                     ' The empty branches leave the hint as it is while it is already showing for
                     ' this area or while the button is held.
-                    If Sleepy = Area AndAlso CommonInfo.OpHint.Enabled Then
+                    If LastArea = Area AndAlso CommonInfo.OpHint.Enabled Then
                     ElseIf CommonInfo.MouseData.LeftButton(Mouse.ButtomKey.Mouth) Then
                     Else
-                        Sleepy = Area
+                        LastArea = Area
                         With CommonInfo.OpHint
                             With .ActionShow
                                 .Clear()
@@ -354,9 +354,9 @@ Partial Public Class HumanBody
                         End With
                     End If
                 Case AreaNo.Mouth
-                    If Sleepy = Area Then
+                    If LastArea = Area Then
                     Else
-                        Sleepy = Area
+                        LastArea = Area
                         With CommonInfo.OpHint
                             With .ActionShow
                                 .Clear()
@@ -368,13 +368,13 @@ Partial Public Class HumanBody
                         End With
                     End If
                 Case AreaNo.Other
-                    If Sleepy = Area Then
+                    If LastArea = Area Then
                     Else
-                        Sleepy = Area
+                        LastArea = Area
                         CommonInfo.OpHint.Enabled = False
                     End If
             End Select
-            If Sleepy = AreaNo.Gauge Then
+            If LastArea = AreaNo.Gauge Then
                 ' Circling farther out counts for more: range 42 gives 0.24 and range 106 gives
                 ' 0.88. For example, power 42 at range 60 gives 17.64, adding 0.99 and taking Int
                 ' yields 18, and Force becomes 18 \ 4 = 4.
@@ -429,7 +429,7 @@ Partial Public Class HumanBody
             End If
             If CommonInfo.MouseData.LeftButton(Mouse.ButtomKey.Mouth) Then
                 '<tooth open>
-                If Sleepy = AreaNo.Mouth AndAlso (ToothStatus = ToothStatusNo.Open OrElse ToothStatus = ToothStatusNo.NeverClose) Then
+                If LastArea = AreaNo.Mouth AndAlso (ToothStatus = ToothStatusNo.Open OrElse ToothStatus = ToothStatusNo.NeverClose) Then
                     If MouthSubSystem.Front > 0 Then
                         Cut()
                         ToothStatus = ToothStatusNo.CountDownClose
@@ -524,7 +524,7 @@ Partial Public Class HumanBody
                 Dim C As Color
 
                 Dim GaugePen As Pen
-                R = CByte(41 + MouthSubSystem.GetNoodlePersentage)
+                R = CByte(41 + MouthSubSystem.GetNoodlePercentage)
                 C = Color.LightGreen
                 GaugePen = New Pen(Color.FromArgb(160, C), 3)
                 Grp.DrawEllipse(GaugePen, New Rectangle(Position - New Point(R, R), New Size(R * 2, R * 2)))
@@ -542,9 +542,9 @@ Partial Public Class HumanBody
                 Grp.DrawEllipse(GaugePen, New Rectangle(Position - New Point(R, R), New Size(R * 2, R * 2)))
                 GaugePen.Dispose()
 
-                ' GetPositin advances the animation on every Draw call, and its coordinates are
+                ' GetPosition advances the animation on every Draw call, and its coordinates are
                 ' fixed rather than offset by Position.
-                If AtitiFlag Then Grp.DrawImage(GrpPage(PageIndex.Tongue).Bmp, Tongue.GetPositin)
+                If AtitiFlag Then Grp.DrawImage(GrpPage(PageIndex.Tongue).Bmp, Tongue.GetPosition)
 
                 If AppearCounter < &HFFUI Then
                     Dim FadeBrush As New SolidBrush(Color.FromArgb(AppearCounter, Color.Black))
