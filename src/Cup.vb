@@ -124,10 +124,10 @@ Public Class Cup
     ''' </summary>
     Default Public Property Position(ByVal Index As PageIndex) As Point
         Get
-            Return _Position(CType(Index, Integer))
+            Return _Position(Index)
         End Get
         Set(ByVal Value As Point)
-            _Position(CType(Index, Integer)) = Value
+            _Position(Index) = Value
         End Set
     End Property
 #End Region
@@ -290,7 +290,7 @@ Public Class Cup
         If Me.myNoodles.mySoup.SteamFlag Then
             With Me.mySteam
                 ' The steam rises from the cup's center X, 4 px above its top edge.
-                .Position = Me._Position(0) + CType(New Point(Me.CupData.Center.X, -4), Size)
+                .Position = Me._Position(0) + New Size(Me.CupData.Center.X, -4)
                 .Launch()
             End With
         End If
@@ -387,7 +387,7 @@ Public Class Cup
             Case LidStatus.Futa
                 ' The lid follows the cup, 1 px above it.
                 If Me._Position(1) <> Me._Position(0) Then
-                    Me._Position(1) = Me._Position(0) - CType(New Point(0, 1), Size)
+                    Me._Position(1) = Me._Position(0) - New Size(0, 1)
                 End If
 
                 Select Case Me._Partner
@@ -408,7 +408,7 @@ Public Class Cup
                         ' The steam burst on peeling appears only when there is soup left.
                         If Me.myNoodles.mySoup.Quantity.Value > 0 Then
                             With Me.mySteam
-                                .Position = Me._Position(0) + CType(New Point(Me.CupData.Center.X + 8, -16), Size)
+                                .Position = Me._Position(0) + New Size(Me.CupData.Center.X + 8, -16)
                                 .Launch()
                             End With
                         End If
@@ -427,7 +427,7 @@ Public Class Cup
             Case LidStatus.Suteru
                 ' The lid moves up and left by 9, 8, ..., 1 px, 45 px in all on each axis. Its
                 ' alpha falls as Counter/10, from 0.8 to 0.1.
-                Me._Position(1) -= CType(New Point(CInt(Me.LidData.MoveValue), CInt(Me.LidData.MoveValue)), Size)
+                Me._Position(1) -= New Size(Me.LidData.MoveValue, Me.LidData.MoveValue)
                 Me.LidData.Counter -= CByte(1)
                 Me.LidData.MoveValue -= CByte(1)
                 ' The turn per tick is -1 while Counter is 6 or more, -2 from 5 to 3, and -3 below
@@ -438,7 +438,7 @@ Public Class Cup
                     Me.SubStatusLid = LidStatus.Nothing
                 Else
                     With Me.GrpPage(PageIndex.Lid)
-                        .Mtrx.Matrix33 = CSng(CDbl(Me.LidData.Counter) / 10)
+                        .Mtrx.Matrix33 = CSng(Me.LidData.Counter / 10)
                         .Attr.SetColorMatrix(.Mtrx)
                     End With
                 End If
@@ -620,7 +620,7 @@ Public Class Cup
             Case LidStatus.Futa
                 ' No lid is drawn once the cup is gone.
                 If Me.Status <> CupStatus.Nothing Then
-                    Grp.DrawImage(Me.GrpPage(PageIndex.Lid).Bmp, Me._Position(1) - CType(New Point(0, 1), Size))
+                    Grp.DrawImage(Me.GrpPage(PageIndex.Lid).Bmp, Me._Position(1) - New Size(0, 1))
                 End If
 
             Case LidStatus.Mekuru, LidStatus.Suteru
@@ -671,8 +671,8 @@ Public Class Cup
 
     Public Sub Preview_ToClipboard(ByVal Index As PageIndex)
         ' Nothing is copied while the page has no bitmap.
-        If Me.GrpPage(CType(Index, Integer)).Bmp IsNot Nothing Then
-            Clipboard.SetImage(Me.GrpPage(CType(Index, Integer)).Bmp)
+        If Me.GrpPage(Index).Bmp IsNot Nothing Then
+            Clipboard.SetImage(Me.GrpPage(Index).Bmp)
         End If
     End Sub
 End Class

@@ -542,12 +542,8 @@ Public Class Form_Main
         BackPage.Grp = Graphics.FromImage(BackPage.Bmp)
         PicScreen.Image = BackPage.Bmp
 
-        ' BackGraphics is only another reference to myPmlGame; setting it to Nothing drops that
-        ' reference, not the engine.
-        Dim BackGraphics As PML_Engine.Core = myPmlGame
-        BackGraphics.Target = BackPage.Grp
-        BackGraphics.Run("OPENING")
-        BackGraphics = Nothing
+        myPmlGame.Target = BackPage.Grp
+        myPmlGame.Run("OPENING")
 
 
         OpeningCounter = 0

@@ -100,7 +100,7 @@ Partial Public Class HumanBody
             ' (30,0) to (0,30) gives +42 and the reverse gives -42. Purely radial movement gives 0
             ' because the angle does not change.
             Dim Power As Integer = CInt(Math.Sqrt((NowPos.X - BeforePos.X) ^ 2 + (NowPos.Y - BeforePos.Y) ^ 2) * RotFlag)
-            Return CInt(Power)
+            Return Power
         End Function
 
         Public ReadOnly Property GetRange() As Integer
@@ -507,7 +507,7 @@ Partial Public Class HumanBody
             End With
         End If
         LungSubSystem.Air = CapacityMax
-        CloseCounter = CByte(90)
+        CloseCounter = 90
         ToothStatus = ToothStatusNo.CountDownClose
     End Sub
 

@@ -242,7 +242,7 @@ Partial Public Class Naruto
     Public Sub Judged(ByVal Answer As Boolean)
         ' True removes the piece. False sends it falling back to StopPoint, after which Behaving
         ' returns it to Show.
-        _Status = CType(IIf(Answer, StatusNo.Nothing, StatusNo.Otiru), StatusNo)
+        _Status = If(Answer, StatusNo.Nothing, StatusNo.Otiru)
     End Sub
 
 

@@ -342,7 +342,7 @@ Public Class Noodle
                 ' A strand released inside the band 240 to 288 inclusive enters the mouth;
                 ' anywhere else it falls back. Top 250 gives Kuwaeru, while Top 300 or 100
                 ' gives Modoru.
-                Me._Status = CByte(IIf(CBool(If(Me.Top > Noodle.MouthTop OrElse Me.Top < Noodle.MouthUnder, 0, 1)), Noodle.StatusNo.Kuwaeru, Noodle.StatusNo.Modoru))
+                Me._Status = If(Me.Top > Noodle.MouthTop OrElse Me.Top < Noodle.MouthUnder, Noodle.StatusNo.Modoru, Noodle.StatusNo.Kuwaeru)
             Case Noodle.StatusNo.Kuwaeru
                 '入り切ったかどうか
                 If Me.Top < Noodle.MouthUnder Then

@@ -252,7 +252,7 @@ Public Class OperationHint
     ''' Call this once per frame. Each call advances the animation by one tick.
     ''' </summary>
     Public Sub Draw(ByVal Grp As Graphics)
-        Dim HintPoint As Point, WorkObj As Object, WorkAB As ActionBit
+        Dim HintPoint As Point, WorkAB As ActionBit
         If Not _Enabled Then Exit Sub
         HintPoint = Me.HintLocate
         ' With HintWithCursor on, the hint follows the cursor and HintLocate becomes an offset
@@ -263,8 +263,7 @@ Public Class OperationHint
             End With
         End If
         Grp.DrawImage(GrpPage(PageIndex.Mouse).Bmp, HintPoint)
-        WorkObj = ActionShow
-        With CType(WorkObj, Generic.Queue(Of ActionBit))
+        With ActionShow
             ' An empty queue shows the mouse alone. A single entry is shown steadily, and the
             ' counter is left untouched.
             Select Case .Count
@@ -277,7 +276,7 @@ Public Class OperationHint
                     ' rotating call, which still draws the same entry; then the next one comes up.
                     If IntervalCounter >= 0 AndAlso IntervalCounter < _Interval Then
                         WorkAB = .Peek
-                        IntervalCounter += CType(1, Byte)
+                        IntervalCounter += 1
                     Else
                         WorkAB = .Dequeue
                         .Enqueue(WorkAB)
@@ -285,8 +284,7 @@ Public Class OperationHint
                     End If
 
             End Select
-        End With 'Generic.Queue(Of ActionBit)
-        WorkObj = Nothing
+        End With 'ActionShow
         With WorkAB
             ' Nothing draws the plain mouse, so pairing it with another action makes that action
             ' blink.

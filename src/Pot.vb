@@ -467,7 +467,7 @@ Public Class Pot
                         ' Holding past the five adding ticks drains 1 per tick, so long presses
                         ' lose water.
                         If HotWater.AddCounter < OneClickLimit Then
-                            HotWater.AddCounter += CType(1, Byte)
+                            HotWater.AddCounter += 1
                             HotWater.Gauge += HotWater.AddCounter
                             If HotWater.Gauge > TankMax Then
                                 '最大値の制限
@@ -476,7 +476,7 @@ Public Class Pot
                         ElseIf HotWater.AddCounter = OneClickLimit Then
                             '過増加制限
                             If HotWater.Gauge > 0 Then
-                                HotWater.Gauge -= CType(1, Integer)
+                                HotWater.Gauge -= 1
                             End If
                         End If
 
@@ -558,9 +558,7 @@ Public Class Pot
                 '---------------------------------------
                 If Math.Abs(_Position.Y - PotData.StopY) > &H10 Then
                     '16ずつ停止位置へ
-                    Dim Increase As Integer
-                    Increase = (&H10 * Math.Sign(PotData.StopY - _Position.Y))
-                    _Position.Y += Increase
+                    _Position.Y += &H10 * Math.Sign(PotData.StopY - _Position.Y)
                 Else
                     _Position.Y = PotData.StopY
                     _Status = StatusNo.Taiki
@@ -601,7 +599,7 @@ Public Class Pot
         If Delta <> 0 OrElse PotData.PressureGauge <= 0 Then
         Else
             'まだ下がれる
-            PotData.PressureGauge -= CType(1, Integer)
+            PotData.PressureGauge -= 1
 
         End If
 
@@ -666,7 +664,7 @@ Public Class Pot
         '-----
         '取っ手
         '-----
-        Theta = CType(IIf(_Status < StatusNo.Slide, &H14, &H10E), Single)
+        Theta = If(_Status < StatusNo.Slide, &H14, &H10E)
         ' The handle image is drawn so its (16, 16) point sits on the pivot. ResetTransform
         ' afterwards also clears any transform the caller had set.
         Grp.TranslateTransform(Me._Position.X + &H82, Me._Position.Y + &H44)

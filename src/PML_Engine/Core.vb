@@ -37,7 +37,7 @@ Public Class Core
     Public Sub Add(ByVal Value As Pack)
         _OrderList.Add(Value.Name)
         _PackList.Add(Value.Name, Value)
-        AddHandler CType(_PackList(Value.Name), Pack).Changed, AddressOf Changed
+        AddHandler Value.Changed, AddressOf Changed
     End Sub
     Public Sub Delete(ByVal Key As String)
         Dim TempKey As String = UCase(Key)
@@ -327,7 +327,6 @@ Public Class Core
                         Case "GRADIENT", "G"
                             SubDataSet = New String() {"", ""}
                             Parameter_Decoder(SubCommandData(1), SubDataSet)
-                            Dim Color1 As Integer = TextBrush.Color.ToArgb
                             If SubDataSet(0) <> "" Then GradientPoint(0) = Color.FromArgb(Val(SubDataSet(0)))
                             If SubDataSet(1) <> "" Then GradientPoint(1) = Color.FromArgb(Val(SubDataSet(1)))
                             GradientFlag = True
