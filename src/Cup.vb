@@ -465,7 +465,7 @@ Public Class Cup
                     ' The grab zone is 122 px tall from the cup top. Its half-width is the soup's
                     ' half-width at that depth plus 3 px. That value must fit in a Byte, or CByte
                     ' throws.
-                    If (.Y >= Me._Position(0).Y) AndAlso (.Y <= Me._Position(0).Y + 122) Then
+                    If (.Y >= Me._Position(0).Y) AndAlso (.Y <= Me._Position(0).Y + Me.CupData.Size.Height) Then
                         Dim SoupHalfSize As Byte = CByte(Me.myNoodles.mySoup.GetHalfWidth(Me._Position(0).Y + 116 - .Y) + 3)
                         If System.Math.Abs(.X - (Me._Position(0).X + CupData.Center.X)) <= SoupHalfSize Then
                             flgGrabbable = True
@@ -567,16 +567,16 @@ Public Class Cup
             Case CupStatus.Oku, CupStatus.Slide, CupStatus.Idou
                 ' The bitmap holds two frames side by side, each Size.Width wide. The second frame
                 ' is drawn over the first.
-                Grp.DrawImage(Me.GrpPage(0).Bmp, Me._Position(0).X, Me._Position(0).Y, _
+                Grp.DrawImage(Me.GrpPage(PageIndex.Cup).Bmp, Me._Position(0).X, Me._Position(0).Y, _
                               New Rectangle(0, 0, Me.CupData.Size.Width, Me.CupData.Size.Height), _
                               GraphicsUnit.Pixel)
-                Grp.DrawImage(Me.GrpPage(0).Bmp, Me._Position(0).X, Me._Position(0).Y, _
+                Grp.DrawImage(Me.GrpPage(PageIndex.Cup).Bmp, Me._Position(0).X, Me._Position(0).Y, _
                               New Rectangle(Me.CupData.Size.Width, 0, Me.CupData.Size.Width, Me.CupData.Size.Height), _
                               GraphicsUnit.Pixel)
 
                 '待機中
             Case CupStatus.Taiki
-                Grp.DrawImage(Me.GrpPage(0).Bmp, Me._Position(0).X, Me._Position(0).Y, _
+                Grp.DrawImage(Me.GrpPage(PageIndex.Cup).Bmp, Me._Position(0).X, Me._Position(0).Y, _
                               New Rectangle(0, 0, Me.CupData.Size.Width, Me.CupData.Size.Height), _
                               GraphicsUnit.Pixel)
 
@@ -584,7 +584,7 @@ Public Class Cup
                 If Me._Partner <> Name.Mouth Then
                     'ラーメン鍋とタイマーにかかるから
                     plusX = Me.CupData.Size.Width \ (2 + CInt(Me._Partner = Name.Nothing))
-                    Grp.DrawImage(Me.GrpPage(0).Bmp, Me._Position(0).X, Me._Position(0).Y, _
+                    Grp.DrawImage(Me.GrpPage(PageIndex.Cup).Bmp, Me._Position(0).X, Me._Position(0).Y, _
                                   New Rectangle(Me.CupData.Size.Width, 0, plusX, Me.CupData.Size.Height), _
                                   GraphicsUnit.Pixel)
                 End If
@@ -596,24 +596,24 @@ Public Class Cup
                     ' also clears any transform the caller had set.
                     Grp.TranslateTransform(CSng(Me._Position(0).X + Me.CupData.Center.X), CSng(Me._Position(0).Y + Me.CupData.Center.Y))
                     Grp.RotateTransform(Me.CupData.Angle)
-                    Grp.DrawImage(Me.GrpPage(0).Bmp, 0 - Me.CupData.Center.X, 0 - Me.CupData.Center.Y, _
+                    Grp.DrawImage(Me.GrpPage(PageIndex.Cup).Bmp, 0 - Me.CupData.Center.X, 0 - Me.CupData.Center.Y, _
                                   New Rectangle(0, 0, Me.CupData.Size.Width, Me.CupData.Size.Height), _
                                   GraphicsUnit.Pixel)
-                    Grp.DrawImage(Me.GrpPage(0).Bmp, 0 - Me.CupData.Center.X, 0 - Me.CupData.Center.Y, _
+                    Grp.DrawImage(Me.GrpPage(PageIndex.Cup).Bmp, 0 - Me.CupData.Center.X, 0 - Me.CupData.Center.Y, _
                                   New Rectangle(Me.CupData.Size.Width, 0, Me.CupData.Size.Width, Me.CupData.Size.Height), _
                                   GraphicsUnit.Pixel)
                     Grp.ResetTransform()
                 Else
-                    Grp.DrawImage(Me.GrpPage(0).Bmp, Me._Position(0).X, Me._Position(0).Y, _
+                    Grp.DrawImage(Me.GrpPage(PageIndex.Cup).Bmp, Me._Position(0).X, Me._Position(0).Y, _
                                   New Rectangle(0, 0, Me.CupData.Size.Width, Me.CupData.Size.Height), _
                                   GraphicsUnit.Pixel)
-                    Grp.DrawImage(Me.GrpPage(0).Bmp, Me._Position(0).X, Me._Position(0).Y, _
+                    Grp.DrawImage(Me.GrpPage(PageIndex.Cup).Bmp, Me._Position(0).X, Me._Position(0).Y, _
                                   New Rectangle(Me.CupData.Size.Width, 0, Me.CupData.Size.Width, Me.CupData.Size.Height), _
                                   GraphicsUnit.Pixel)
                 End If
 
             Case CupStatus.Preview
-                Grp.DrawImage(Me.GrpPage(0).Bmp, Me._Position(0))
+                Grp.DrawImage(Me.GrpPage(PageIndex.Cup).Bmp, Me._Position(0))
         End Select
 
         Select Case Me.SubStatusLid

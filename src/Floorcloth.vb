@@ -139,7 +139,7 @@ Partial Public Class Floorcloth
                 End With
 
                 ' This is the same fill colour as the puddle in Draw.
-                .Grp.FillPath(New SolidBrush(Color.FromArgb(-1358888961)), Path)
+                .Grp.FillPath(New SolidBrush(Color.FromArgb(Soup.HotWaterColor)), Path)
                 .Grp.DrawPath(New Pen(Color.LightBlue), Path)
                 .Grp.DrawArc(New Pen(Color.White, 3.0!), 3, 12 - 3, 10, 12, 180, 70)              'Fig．01
             End With
@@ -249,7 +249,7 @@ Partial Public Class Floorcloth
                         .AddLine(ScreenData.Client.Width, ScreenData.Table.Y - 8, ScreenData.Client.Width, ScreenData.Table.Y - 1)
                         .CloseFigure()
                     End With
-                    Dim PuddleBrush As New SolidBrush(Color.FromArgb(-1358888961))
+                    Dim PuddleBrush As New SolidBrush(Color.FromArgb(Soup.HotWaterColor))
                     With Grp
                         .FillPath(PuddleBrush, Path)
                         .DrawPath(Pens.LightBlue, Path)

@@ -1300,7 +1300,7 @@ Public Class Form_Main
                          String.Format("   Front={0,4} / Rear={1,4} (余裕={2,4})", _
                                                    .Quantity.Front, _
                                                    .Quantity.Rear, _
-                                                   2048 - .Quantity.GetTotal) & _
+                                                   HumanBody.CapacityMax - .Quantity.GetTotal) & _
                          ControlChars.NewLine & _
                          "   Foce=" & RSet(.Force.ToString, 4) & ", " & .OutputParameter & ControlChars.NewLine & _
                          ControlChars.NewLine

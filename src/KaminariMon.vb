@@ -6,7 +6,7 @@ Imports System.Drawing.Drawing2D
 ''' </summary>
 Public Class KaminariMon
 
-    Private GrpPage(1) As GraphicPage
+    Private GrpPage(TypeIndex.Length - 1) As GraphicPage
     Private _Status As StatusNo
     Private DataList As New List(Of DataPack)
 
@@ -104,7 +104,7 @@ Public Class KaminariMon
 
             .Grp.DrawLines(Pens.Red, Points)
 
-            With GrpPage(0)
+            With GrpPage(TypeIndex.Piece)
 
                 ' 17*3+2 by 7*3+2 gives 53 by 23, a one pixel margin on every side, with the
                 ' center at (26,11).
@@ -126,7 +126,7 @@ Public Class KaminariMon
 
             End With
 
-            With GrpPage(1)
+            With GrpPage(TypeIndex.Ring)
 
                 .Bmp = New Bitmap(255, 255)
                 .Grp = Graphics.FromImage(.Bmp)
@@ -135,7 +135,7 @@ Public Class KaminariMon
                 .Grp.TranslateTransform(.Center.X, .Center.Y)
                 ' Twelve copies turned 30 degrees apart close a full ring around the center.
                 For Pixel = 0 To 11
-                    .Grp.DrawImage(GrpPage(0).Bmp, -GrpPage(0).Center.X, -GrpPage(1).Center.Y)
+                    .Grp.DrawImage(GrpPage(TypeIndex.Piece).Bmp, -GrpPage(TypeIndex.Piece).Center.X, -GrpPage(TypeIndex.Ring).Center.Y)
                     .Grp.RotateTransform(30.0F)
                 Next
                 .Grp.ResetTransform()
@@ -247,8 +247,8 @@ Public Class KaminariMon
             Case Is = StatusNo.Preview
 
                 ' Both pages are drawn unscaled at the origin, one over the other.
-                Grp.DrawImage(GrpPage(0).Bmp, New Point(0, 0))
-                Grp.DrawImage(GrpPage(1).Bmp, New Point(0, 0))
+                Grp.DrawImage(GrpPage(TypeIndex.Piece).Bmp, New Point(0, 0))
+                Grp.DrawImage(GrpPage(TypeIndex.Ring).Bmp, New Point(0, 0))
 
         End Select
 

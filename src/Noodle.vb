@@ -363,7 +363,7 @@ Public Class Noodle
             Case Noodle.StatusNo.Kuwaeru	'口に入る時は一定で
                 If MoveForce > 0 Then
                     '一杯制限をつける
-                    Dim amari As Integer = 2048 - MouthQuantity.GetTotal()
+                    Dim amari As Integer = HumanBody.CapacityMax - MouthQuantity.GetTotal()
                     ' Upward pushes are capped by the room left below 2048. With 2000 already
                     ' in the mouth, a force of 100 moves only 48, and a full mouth gives 0 or
                     ' less.

@@ -492,7 +492,7 @@ Public Class Pot
                 ' is clamped to 0..PressureMax.
                 If Delta = 0 Then
                 Else
-                    PotData.PressureGauge -= (Delta \ 120) * 4
+                    PotData.PressureGauge -= (Delta \ Mouse.WHEEL_DELTA) * 4
                     If PotData.PressureGauge > PressureMax Then
                         PotData.PressureGauge = PressureMax
                     End If

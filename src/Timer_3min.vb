@@ -17,7 +17,7 @@ Partial Public Class Timer_3min
     Private Shared Roll(Time1Roll - 1) As PointF '計量器回転座標
     ''' <summary>
     ''' The order matters: Length is the page count, GearRoll is sized from GearS - GearL, and Draw
-    ''' indexes GearRoll with i - 3.
+    ''' indexes GearRoll with i - GearL.
     ''' </summary>
     Public Enum PageIndex As Byte
         Timer
@@ -422,12 +422,11 @@ Partial Public Class Timer_3min
                 GearRoll(1) = (GearRoll(1) + 360) Mod 360
                 For i As PageIndex = PageIndex.GearL To PageIndex.GearS '歯車
                     Grp.TranslateTransform(_Position.X + IIf(i = PageIndex.GearL, 54, 73), _Position.Y + IIf(i = PageIndex.GearL, 75, 84))
-                    ' The GearRoll index is the page index minus 3, which relies on GearL and
-                    ' GearS being 3 and 4.
-                    If GearRoll(i - 3) = 180 Then
+                    ' GearRoll counts its gears from GearL.
+                    If GearRoll(i - PageIndex.GearL) = 180 Then
                         Grp.TranslateTransform(1, 1)
                     End If
-                    Grp.RotateTransform(GearRoll(i - 3))
+                    Grp.RotateTransform(GearRoll(i - PageIndex.GearL))
                     Grp.DrawImage(GrpPage(i).Bmp, New Point(-GrpPage(i).Bmp.Width \ 2, -GrpPage(i).Bmp.Height \ 2))
                     Grp.ResetTransform()
                 Next
@@ -485,12 +484,12 @@ Partial Public Class Timer_3min
                 If m < 360 Then
                     Zero_Force = &HFF
                 Else
-                    Zero_Force = 255 - 0.5333333333333333 * ((TimerData.Counter - 360) Mod Time1Roll)
+                    Zero_Force = 255 - 192 / 360 * ((TimerData.Counter - 360) Mod Time1Roll)
                 End If
                 If m < 540 Then
                     Prev_Force = 0
                 Else
-                    Prev_Force = 1.0666666666666667 * ((TimerData.Counter - 540) Mod Time1Roll)
+                    Prev_Force = 192 / 180 * ((TimerData.Counter - 540) Mod Time1Roll)
                 End If
                 Dim PtTime As Point = _Position + TimerData.Center + New Size(1, 2)
                 ' At the end z - 1 is -1, drawn with alpha 0.
