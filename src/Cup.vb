@@ -304,11 +304,11 @@ Public Class Cup
                 ' This clamps X to the range -2W/3 .. ClientWidth - W/3. In VB, CInt(True) is -1,
                 ' so each term subtracts the overshoot. For example, with W = 90 and X = -75, X
                 ' becomes -75 + (-1)(-75 + 60) = -60.
-                Dim milSlideLimit As Integer = Me.CupData.Size.Width \ 3
-                Dim LimitX As Integer = CommonInfo.ScreenData.Client.Width - milSlideLimit
-                milSlideLimit *= -2
+                Dim MinSlideLimit As Integer = Me.CupData.Size.Width \ 3
+                Dim LimitX As Integer = CommonInfo.ScreenData.Client.Width - MinSlideLimit
+                MinSlideLimit *= -2
                 Me._Position(0).X += _
-                     (CInt(Me._Position(0).X < milSlideLimit) * (Me._Position(0).X - milSlideLimit)) + _
+                     (CInt(Me._Position(0).X < MinSlideLimit) * (Me._Position(0).X - MinSlideLimit)) + _
                      (CInt(Me._Position(0).X > LimitX) * (Me._Position(0).X - LimitX))
 
                 ' The Stop sign blinks within 16 px of the goal. That is the same distance at

@@ -57,7 +57,7 @@ Public Class OperationHint
     Private Sub Make()
         Dim WorkIndex As PageIndex
         Dim WorkPoints As Point()
-        Dim OfferY As Integer
+        Dim OffsetY As Integer
         Dim FillColor As Color
         Dim WorkGH As New Drawing2D.GraphicsPath
         Dim WorkPen As Pen
@@ -67,15 +67,15 @@ Public Class OperationHint
         With GrpPage(WorkIndex)
             .Bmp = New Bitmap(33, 57)
             .Grp = Graphics.FromImage(.Bmp)
-            OfferY = 8
+            OffsetY = 8
             With WorkGH
-                .AddArc(1, OfferY, 15, 15, 180, 90)
-                .AddArc(16, OfferY, 15, 15, 270, 90)
-                .AddArc(1, OfferY + 17, 30, 30, 340, 220)
+                .AddArc(1, OffsetY, 15, 15, 180, 90)
+                .AddArc(16, OffsetY, 15, 15, 270, 90)
+                .AddArc(1, OffsetY + 17, 30, 30, 340, 220)
                 .CloseFigure()
                 .AddLines(New Point() {New Point(15, 0), _
-                                       New Point(15, OfferY), _
-                                       New Point(17, OfferY), _
+                                       New Point(15, OffsetY), _
+                                       New Point(17, OffsetY), _
                                        New Point(17, 0)})
                 ' The fill happens here, before the wheel and seam lines are added, so only the
                 ' body is filled. Everything added after this is outlined only.
@@ -83,15 +83,15 @@ Public Class OperationHint
                 '塗る
                 GrpPage(WorkIndex).Grp.FillPath(Brushes.LightGray, WorkGH)
                 'ホイール
-                .AddArc(12, OfferY + 5, 8, 8, 180, 180)
-                .AddArc(12, OfferY + 11, 8, 8, 0, 180)
+                .AddArc(12, OffsetY + 5, 8, 8, 180, 180)
+                .AddArc(12, OffsetY + 11, 8, 8, 0, 180)
                 .CloseFigure()
-                .AddLine(16, OfferY + 1, 16, OfferY + 4)
+                .AddLine(16, OffsetY + 1, 16, OffsetY + 4)
                 .StartFigure()
                 '枠
-                .AddLine(2, OfferY + 17, 11, OfferY + 16)
+                .AddLine(2, OffsetY + 17, 11, OffsetY + 16)
                 .StartFigure()
-                .AddLine(21, OfferY + 16, 30, OfferY + 17)
+                .AddLine(21, OffsetY + 16, 30, OffsetY + 17)
             End With '描画パスの作成
             With .Grp
                 ' Drawing black at 3 px and then white at 1 px over it gives a white line with a

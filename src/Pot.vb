@@ -579,11 +579,11 @@ Public Class Pot
         '付加出力
         '-----
         If PotData.PressureGauge > 0 AndAlso HotWater.Gauge > 0 Then
-            Dim Squce As Byte, PourVolume As Byte
+            Dim Flow As Byte, PourVolume As Byte
             ' Flow per tick is 1 + heat \ 16. Heat 1..15 pours 1 and heat 64 pours 5, never more
             ' than the gauge holds.
-            Squce = &H1 + PotData.PressureGauge \ &H10
-            PourVolume = IIf(HotWater.Gauge < Squce, HotWater.Gauge, Squce)
+            Flow = &H1 + PotData.PressureGauge \ &H10
+            PourVolume = IIf(HotWater.Gauge < Flow, HotWater.Gauge, Flow)
             HotWater._OutValue += PourVolume
             HotWater.Gauge -= HotWater._OutValue
             ' This scrolls the stream image by the amount poured. Adding 16 before Mod keeps
